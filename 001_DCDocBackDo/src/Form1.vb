@@ -24,7 +24,7 @@ ByVal cchBuffer As Integer) As Integer
     ''' Returns the 8.3 form of an existing path. If the call fails it returns 0, and the result is
     ''' an empty string.
     ''' </summary>
-    Function ShortPath(ByVal Path As String) As String
+    Shared Function ShortPath(ByVal Path As String) As String
         Dim iPos As Integer
         Dim sShortened As String
         Dim TPath As String
@@ -93,7 +93,7 @@ ByVal cchBuffer As Integer) As Integer
         Dim epos As Integer
         Dim ExeDir As String
         Dim ExeName As String
-        epos = InStrRev(Application.ExecutablePath, "\")
+        epos = InStrRev(Application.ExecutablePath, IO.Path.DirectorySeparatorChar)
         ExeDir = Microsoft.VisualBasic.Left(Application.ExecutablePath, epos - 1)
         ExeName = Mid(Application.ExecutablePath, epos + 1)
         WriteLogs = False
@@ -131,7 +131,7 @@ ByVal cchBuffer As Integer) As Integer
         ContinueMode = GetSetting(AppTitle, "Default", "ContinueDoMode", "") = "1"
 
         drive = Application.ExecutablePath
-        path = Microsoft.VisualBasic.Left(drive, InStrRev(drive, "\") - 1)
+        path = Microsoft.VisualBasic.Left(drive, InStrRev(drive, IO.Path.DirectorySeparatorChar) - 1)
         ' Arguments are tab-separated. By position: 0 list file, 1 total count, 2 DoAll, 3
         ' logging, 4 unlink/property mode, 5 CloneSelection, 6 find/insert file, 7 insert mode, 8
         ' shared insert value, 14 image extraction, 15 to 22 image options.

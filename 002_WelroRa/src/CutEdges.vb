@@ -89,7 +89,7 @@ Module CutEdges
         ' Example: a width of 800 with WhiteBarRate 5 gives 800 * 5 / 100 = 40 pixels added on
         ' every side.
         iArea = Convert.ToInt32(iWidth * WhiteBarRate / 100)
-        b = Cut(b, cropped_l2 - iArea, cropped_l - iArea, cropped_R - cropped_l2 + 2 * iArea, cropped_R2 - cropped_l + 2 * iArea)
+        Return Cut(b, cropped_l2 - iArea, cropped_l - iArea, cropped_R - cropped_l2 + 2 * iArea, cropped_R2 - cropped_l + 2 * iArea)
 
     End Function
 
