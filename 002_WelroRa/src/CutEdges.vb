@@ -10,7 +10,7 @@ Module CutEdges
         Dim cropped_l As Integer = 0
 
 
-        Dim b As New Bitmap(FilePath) '打开图片
+        Dim b As New Bitmap(IO.Path.GetFullPath(FilePath)) '打开图片
 
         Dim cropped_l2, cropped_R, cropped_R2 As Integer
         cropped_l2 = 0

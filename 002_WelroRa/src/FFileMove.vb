@@ -93,9 +93,8 @@ Public Class FFileMove
                         j = j + 1
                         My.Application.DoEvents()
                     Loop
-                    ' j = 1 means name(1) was free, and the file then takes the plain name with no
-                    ' suffix.
-                    If j > 1 Then
+                    ' The plain name is taken, so the file always gets the free suffix, (1) first.
+                    If j > 0 Then
                         On Error Resume Next
                         MoveFile(Sp, DirPath & "(" & j & ")" & Ext)
                     Else

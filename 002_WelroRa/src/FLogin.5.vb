@@ -54,7 +54,7 @@ Partial Public Class FLogin
         Timer1.Tag = Val(Timer1.Tag) - 1
         Dim Value As Object = Val(Timer1.Tag)
         If Value > 0 Then
-            Value = DateAdd(DateInterval.Second, Value, "00:00:00")
+            Value = DateAdd(DateInterval.Second, Value, CDate("00:00:00"))
             LState.Text = "您曾尝试非法充值的次数太多，请端正光明行事，您还需在小黑屋继续面壁还剩余" & Value & "，如需要解封，请QQ技术支持有偿解封！！！"
         Else
             SaveSetting("DCDocBatDo", "Default", "IligalTry", "")

@@ -90,6 +90,13 @@ Module ModPublic
     End Function
 
     ''' <summary>
+    ''' The 8.3 form of a path, as the worker's Form1 gives it.
+    ''' </summary>
+    Public Function ShortPath(ByVal Path As String) As String
+        Return DCDocBackDo.Form1.ShortPath(Path)
+    End Function
+
+    ''' <summary>
     ''' Opens a file with its program, as the shell does; more than 32 on success.
     ''' </summary>
     Public Function ShellExecute(ByVal hwnd As Long, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Long) As Long
@@ -189,7 +196,7 @@ Module ModPublic
     ''' ImgW.RotateImage (clockwise for positive) needs to level its dark lines; Found tells whether
     ''' one was measured. The dark pixels (grey below 128) are projected onto rows along each trial
     ''' angle from -Dotext to Dotext degrees in 0.1 degree steps, and the angle whose row profile is
-    ''' sharpest (largest sum of squared row counts) wins. The first try measures only the middle
+    ''' sharpest (largest sum of squared steps between neighbouring rows) wins. The first try measures only the middle
     ''' RealPers share of the page (0.8 keeps the middle 80% in both directions), so mostly the text
     ''' lines; the second try measures the whole page, frame included.
     ''' </summary>
@@ -218,13 +225,15 @@ Module ModPublic
         Worst = Double.MaxValue
         For K = -Steps To Steps
             ' A dark pixel at X, Y lies on row Y - X * tan(angle) of a line sloping at that angle.
-            Dim Tn = Math.Tan(K / 10 * Math.PI / 180), Cnt(H + 2 * Off) As Integer
+            ' The pixel is shared between the two nearest rows, so that the profile changes smoothly.
+            Dim Tn = Math.Tan(K / 10 * Math.PI / 180), Cnt(H + 2 * Off) As Double
             For I = 0 To Xs.Count - 1
-                Cnt(CInt(Ys(I) - Xs(I) * Tn) + Off) += 1
+                Dim Rw = Ys(I) - Xs(I) * Tn + Off, Ri = Math.Floor(Rw)
+                Cnt(Ri) += 1 - (Rw - Ri) : Cnt(Ri + 1) += Rw - Ri
             Next
             Score = 0
-            For Each N In Cnt
-                Score += CDbl(N) * N
+            For I = 1 To Cnt.Length - 1
+                Score += (Cnt(I) - Cnt(I - 1)) ^ 2
             Next
             If Score > Best Then Best = Score : BestK = K
             If Score < Worst Then Worst = Score

@@ -10,7 +10,7 @@ Module TiffOp
 
     Public Function GetTiffPages(ByVal TiffFile As String) As Integer
         Dim img As Image
-        img = System.Drawing.Bitmap.FromFile(TiffFile)
+        img = System.Drawing.Bitmap.FromFile(Path.GetFullPath(TiffFile))
         GetTiffPages = img.GetFrameCount(FrameDimension.Page)
         ' FromFile keeps the file locked until Dispose.
         img.Dispose()
@@ -33,7 +33,7 @@ Module TiffOp
             For Each tif In tifFiles
                 folder = Path.GetDirectoryName(tif)
                 fileTitle = Path.GetFileNameWithoutExtension(tif)
-                img = Image.FromFile(tif)
+                img = Image.FromFile(Path.GetFullPath(tif))
                 For ndx = 0 To img.GetFrameCount(FrameDimension.Page) - 1
                     '第几张
                     img.SelectActiveFrame(FrameDimension.Page, ndx)
@@ -41,7 +41,7 @@ Module TiffOp
                     bmp = cvt(bmp)
                     ' Pages are numbered from zero, e.g. scan.tif with 3 pages gives scan_0.tif to
                     ' scan_2.tif beside the source.
-                    bmp.Save(String.Format("{0}\{1}_{2}.tif", folder, fileTitle, ndx), ici, eps)
+                    bmp.Save(Path.GetFullPath(String.Format("{0}\{1}_{2}.tif", folder, fileTitle, ndx)), ici, eps)
                     bmp.Dispose()
                 Next
 

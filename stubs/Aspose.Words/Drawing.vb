@@ -1,7 +1,6 @@
-' Replacement for Aspose.Words, written for this project: the members its callers use, handing the
-' work on to DocumentFormat.OpenXml (and System.Drawing for rendering pictures). Only Office Open XML
-' is handled; the legacy binary .doc format is not supported (loading a non-OOXML file, or Save with
-' SaveFormat.Doc, throws).
+' Replacement for Aspose.Words written for this project: the members its callers use, handing the work
+' on to DocumentFormat.OpenXml (System.Drawing renders pictures). Only Office Open XML is handled: the
+' legacy binary .doc format is not supported (loading a non-OOXML file, or Save with SaveFormat.Doc, throws).
 Imports System.IO
 Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Packaging
@@ -13,7 +12,7 @@ Imports GD = System.Drawing
 Imports GI = System.Drawing.Imaging
 
 Namespace Drawing
-    ''' <summary>A DrawingML picture (w:drawing, inline or anchored) or a VML shape (v:shape/v:rect).</summary>
+    ' A DrawingML picture (w:drawing, inline or anchored) or a VML shape (v:shape, v:rect).
     Public Class Shape
         Inherits CompositeNode
         Friend Sub New(doc As Document, el As OpenXmlElement)
@@ -26,40 +25,29 @@ Namespace Drawing
             End Get
         End Property
 
-        Private ReadOnly Property Part As OpenXmlPart
-            Get
-                Return Doc.PartOf(El)
-            End Get
-        End Property
-
-        Private Function ImageRelId() As String
-            If TypeOf El Is W.Drawing Then
-                Dim b = El.Descendants(Of A.Blip)().FirstOrDefault()
-                Return If(b Is Nothing OrElse b.Embed Is Nothing, Nothing, b.Embed.Value)
-            End If
-            Dim im = El.Descendants(Of V.ImageData)().FirstOrDefault()
-            Return If(im Is Nothing OrElse im.RelationshipId Is Nothing, Nothing, im.RelationshipId.Value)
-        End Function
-
-        Friend Function ImageBytes() As Byte()
-            Dim id = ImageRelId()
+        Private Function ImagePart() As ImagePart
+            Dim id = If(TypeOf El Is W.Drawing, El.Descendants(Of A.Blip)().FirstOrDefault()?.Embed?.Value,
+                        El.Descendants(Of V.ImageData)().FirstOrDefault()?.RelationshipId?.Value)
             Dim p As OpenXmlPart = Nothing
-            If String.IsNullOrEmpty(id) OrElse Not Part.TryGetPartById(id, p) OrElse Not TypeOf p Is ImagePart Then Return Nothing
-            Using s = p.GetStream(), ms As New MemoryStream()
-                s.CopyTo(ms)
-                Return ms.ToArray()
-            End Using
+            If id Is Nothing OrElse Not Doc.PartOf(El).TryGetPartById(id, p) Then Return Nothing
+            Return TryCast(p, ImagePart)
         End Function
 
         Public ReadOnly Property HasImage As Boolean
             Get
-                Dim id = ImageRelId()
-                Dim p As OpenXmlPart = Nothing
-                Return Not String.IsNullOrEmpty(id) AndAlso Part.TryGetPartById(id, p) AndAlso TypeOf p Is ImagePart
+                Return ImagePart() IsNot Nothing
             End Get
         End Property
 
-        ''' <summary>Width in points (extent EMU / 12700, or the VML style width).</summary>
+        Friend Function ImageBytes() As Byte()
+            Dim ms As New MemoryStream()
+            Using s = ImagePart().GetStream()
+                s.CopyTo(ms)
+            End Using
+            Return ms.ToArray()
+        End Function
+
+        ' Size in points: the extent in EMU / 12700, or the VML style's width and height.
         Public ReadOnly Property Width As Double
             Get
                 Return Size(True)
@@ -73,61 +61,42 @@ Namespace Drawing
         End Property
 
         Private Function Size(wide As Boolean) As Double
-            If TypeOf El Is W.Drawing Then
-                Dim x = El.Descendants(Of DW.Extent)().FirstOrDefault()
-                If x Is Nothing Then Return 0
-                Dim v = If(wide, x.Cx, x.Cy)
-                Return If(v Is Nothing, 0, v.Value / 12700.0)
-            End If
-            Dim st = El.GetAttributes().Where(Function(a) a.LocalName = "style").Select(Function(a) a.Value).FirstOrDefault()
-            Dim m = System.Text.RegularExpressions.Regex.Match(If(st, ""), "(?:^|;)\s*" & If(wide, "width", "height") & "\s*:\s*([\d.]+)\s*([a-z]*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim x = El.Descendants(Of DW.Extent)().FirstOrDefault()
+            If x IsNot Nothing Then Return If(If(wide, x.Cx, x.Cy)?.Value, 0) / 12700.0
+            Dim m = System.Text.RegularExpressions.Regex.Match(If(Attr("style"), ""), If(wide, "width", "height") & "\s*:\s*([\d.]+)\s*([a-z]*)")
             If Not m.Success Then Return 0
-            Dim n = Double.Parse(m.Groups(1).Value, Globalization.CultureInfo.InvariantCulture)
-            Select Case m.Groups(2).Value.ToLowerInvariant()
-                Case "in" : Return n * 72
-                Case "cm" : Return n * 72 / 2.54
-                Case "mm" : Return n * 72 / 25.4
-                Case "px", "" : Return n * 0.75
-                Case "pc" : Return n * 12
-                Case Else : Return n
-            End Select
+            Dim units = New Dictionary(Of String, Double) From {{"in", 72}, {"cm", 72 / 2.54}, {"mm", 72 / 25.4}, {"px", 0.75}, {"", 0.75}, {"pc", 12}}
+            Dim f As Double = 1
+            units.TryGetValue(m.Groups(2).Value, f)
+            Return Double.Parse(m.Groups(1).Value, Globalization.CultureInfo.InvariantCulture) * If(f = 0, 1, f)
         End Function
 
-        ''' <summary>The address the picture links to. Setting "" removes the link on the picture
-        ''' (a:hlinkClick, VML href) and any w:hyperlink around it.</summary>
+        Private Function Attr(name As String) As String
+            Return El.GetAttributes().Where(Function(x) x.LocalName = name).Select(Function(x) x.Value).FirstOrDefault()
+        End Function
+
+        ' Where the picture links to. Setting "" removes the link on the picture (a:hlinkClick,
+        ' VML href) and any w:hyperlink around it.
         Public Property HRef As String
             Get
-                Dim hl = El.Descendants(Of A.HyperlinkOnClick)().FirstOrDefault()
-                Dim id = If(hl Is Nothing OrElse hl.Id Is Nothing, Nothing, hl.Id.Value)
-                If id Is Nothing Then
-                    Dim vh = El.GetAttributes().Where(Function(a) a.LocalName = "href").Select(Function(a) a.Value).FirstOrDefault()
-                    If vh IsNot Nothing Then Return vh
-                    Dim wh = El.Ancestors(Of W.Hyperlink)().FirstOrDefault()
-                    If wh Is Nothing Then Return ""
-                    If wh.Id Is Nothing Then Return If(wh.Anchor Is Nothing, "", "#" & wh.Anchor.Value)
-                    id = wh.Id.Value
-                End If
-                Dim rel = Part.HyperlinkRelationships.FirstOrDefault(Function(h) h.Id = id)
-                Return If(rel Is Nothing, "", rel.Uri.OriginalString)
+                Dim id = If(El.Descendants(Of A.HyperlinkOnClick)().FirstOrDefault()?.Id?.Value, El.Ancestors(Of W.Hyperlink)().FirstOrDefault()?.Id?.Value)
+                If id Is Nothing Then Return If(Attr("href"), "")
+                Return If(Doc.PartOf(El).HyperlinkRelationships.FirstOrDefault(Function(h) h.Id = id)?.Uri.OriginalString, "")
             End Get
             Set(value As String)
-                For Each hl In El.Descendants(Of A.HyperlinkOnClick)().ToList()
-                    hl.Remove()
-                Next
-                For Each a In El.GetAttributes().Where(Function(x) x.LocalName = "href").ToList()
-                    El.RemoveAttribute(a.LocalName, a.NamespaceUri)
-                Next
+                El.Descendants(Of A.HyperlinkOnClick)().ToList().ForEach(Sub(h) h.Remove())
+                If Attr("href") IsNot Nothing Then El.RemoveAttribute("href", "")
                 For Each wh In El.Ancestors(Of W.Hyperlink)().ToList()
                     For Each c In wh.ChildElements.ToList()
-                        c.Remove() : wh.InsertBeforeSelf(c)
+                        c.Remove()
+                        wh.InsertBeforeSelf(c)
                     Next
                     wh.Remove()
                 Next
                 If String.IsNullOrEmpty(value) Then Return
                 If TypeOf El Is W.Drawing Then
-                    Dim dp = El.Descendants(Of DW.DocProperties)().FirstOrDefault()
-                    Dim id = Part.AddHyperlinkRelationship(DocumentBuilder.MakeUri(value), True).Id
-                    If dp IsNot Nothing Then dp.PrependChild(New A.HyperlinkOnClick() With {.Id = id})
+                    Dim id = Doc.PartOf(El).AddHyperlinkRelationship(DocumentBuilder.MakeUri(value), True).Id
+                    El.Descendants(Of DW.DocProperties)().FirstOrDefault()?.PrependChild(New A.HyperlinkOnClick() With {.Id = id})
                 Else
                     El.SetAttribute(New OpenXmlAttribute("href", "", value))
                 End If
@@ -148,50 +117,35 @@ Namespace Saving
     End Enum
 
     Public Class ImageSaveOptions
+        ' Png, Jpeg, Tiff, Gif or Bmp.
         Public Sub New(saveFormat As SaveFormat)
-            Select Case saveFormat
-                Case SaveFormat.Png, SaveFormat.Jpeg, SaveFormat.Tiff, SaveFormat.Gif, SaveFormat.Bmp
-                Case Else
-                    Throw New NotSupportedException("Image format " & saveFormat.ToString() & " is not supported.")
-            End Select
+            If saveFormat < SaveFormat.Tiff Then Throw New NotSupportedException("Not an image format: " & saveFormat.ToString())
             Me.SaveFormat = saveFormat
         End Sub
         Public Property SaveFormat As SaveFormat
         Public Property ImageColorMode As ImageColorMode
         Public Property HorizontalResolution As Single = 96
         Public Property VerticalResolution As Single = 96
-        Public WriteOnly Property Resolution As Single
-            Set(v As Single)
-                HorizontalResolution = v : VerticalResolution = v
-            End Set
-        End Property
     End Class
 End Namespace
 
 Namespace Rendering
-    ''' <summary>Writes a shape's picture, scaled to the shape's size at the chosen resolution.</summary>
+    ' Writes a shape's picture scaled to the shape's size at the chosen resolution.
     Public Class ShapeRenderer
         Private ReadOnly _s As Drawing.Shape
         Friend Sub New(s As Drawing.Shape)
             _s = s
         End Sub
 
+        ' Writes through a FileStream, which Mono's IOMAP maps for paths with '\'.
         Public Sub Save(fileName As String, options As Saving.ImageSaveOptions)
-            ' A FileStream, not System.Drawing's own file access, so Mono's IOMAP maps '\' paths.
-            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.ReadWrite)
-                Save(fs, options)
-            End Using
-        End Sub
-
-        Public Sub Save(stream As Stream, options As Saving.ImageSaveOptions)
-            Dim bytes = _s.ImageBytes()
-            If bytes Is Nothing Then Throw New InvalidOperationException("The shape has no image.")
             Dim dx = If(options.HorizontalResolution > 0, options.HorizontalResolution, 96.0F)
             Dim dy = If(options.VerticalResolution > 0, options.VerticalResolution, 96.0F)
-            Using src = GD.Image.FromStream(New MemoryStream(bytes))
-                Dim w = If(_s.Width > 0, CInt(Math.Round(_s.Width * dx / 72)), src.Width)
-                Dim h = If(_s.Height > 0, CInt(Math.Round(_s.Height * dy / 72)), src.Height)
-                Using bmp As New GD.Bitmap(Math.Max(w, 1), Math.Max(h, 1), GI.PixelFormat.Format32bppArgb)
+            Dim ms As New MemoryStream()
+            Using src = GD.Image.FromStream(New MemoryStream(_s.ImageBytes()))
+                Dim w = If(_s.Width > 0, CInt(System.Math.Round(_s.Width * dx / 72)), src.Width)
+                Dim h = If(_s.Height > 0, CInt(System.Math.Round(_s.Height * dy / 72)), src.Height)
+                Using bmp As New GD.Bitmap(System.Math.Max(w, 1), System.Math.Max(h, 1), GI.PixelFormat.Format32bppArgb)
                     bmp.SetResolution(dx, dy)
                     Using g = GD.Graphics.FromImage(bmp)
                         If options.SaveFormat <> SaveFormat.Png Then g.Clear(GD.Color.White)
@@ -199,33 +153,76 @@ Namespace Rendering
                         g.DrawImage(src, 0, 0, bmp.Width, bmp.Height)
                     End Using
                     If options.ImageColorMode <> Saving.ImageColorMode.None Then Recolor(bmp, options.ImageColorMode = Saving.ImageColorMode.BlackAndWhite)
-                    Dim fmt As GI.ImageFormat
-                    Select Case options.SaveFormat
-                        Case SaveFormat.Jpeg : fmt = GI.ImageFormat.Jpeg
-                        Case SaveFormat.Tiff : fmt = GI.ImageFormat.Tiff
-                        Case SaveFormat.Gif : fmt = GI.ImageFormat.Gif
-                        Case SaveFormat.Bmp : fmt = GI.ImageFormat.Bmp
-                        Case Else : fmt = GI.ImageFormat.Png
-                    End Select
-                    bmp.Save(stream, fmt)
+                    Dim fmts = {GI.ImageFormat.Tiff, GI.ImageFormat.Png, GI.ImageFormat.Bmp, GI.ImageFormat.Jpeg, GI.ImageFormat.Gif}
+                    bmp.Save(ms, fmts(options.SaveFormat - SaveFormat.Tiff))
                 End Using
+            End Using
+            Dim bytes = StampDpi(ms.ToArray(), options.SaveFormat, dx, dy)
+            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
+                fs.Write(bytes, 0, bytes.Length)
             End Using
         End Sub
 
-        ''' <summary>Grey by luminance; black and white by a threshold at half brightness.</summary>
+        ' Grey by luminance; black and white by a threshold at half brightness.
         Private Shared Sub Recolor(bmp As GD.Bitmap, blackWhite As Boolean)
-            Dim r As New GD.Rectangle(0, 0, bmp.Width, bmp.Height)
-            Dim data = bmp.LockBits(r, GI.ImageLockMode.ReadWrite, GI.PixelFormat.Format32bppArgb)
-            Dim n = Math.Abs(data.Stride) * bmp.Height
-            Dim px(n - 1) As Byte
-            Runtime.InteropServices.Marshal.Copy(data.Scan0, px, 0, n)
-            For i = 0 To n - 4 Step 4
+            Dim data = bmp.LockBits(New GD.Rectangle(0, 0, bmp.Width, bmp.Height), GI.ImageLockMode.ReadWrite, GI.PixelFormat.Format32bppArgb)
+            Dim px(System.Math.Abs(data.Stride) * bmp.Height - 1) As Byte
+            Runtime.InteropServices.Marshal.Copy(data.Scan0, px, 0, px.Length)
+            For i = 0 To px.Length - 4 Step 4
                 Dim y = CInt(0.114 * px(i) + 0.587 * px(i + 1) + 0.299 * px(i + 2))
                 If blackWhite Then y = If(y >= 128, 255, 0)
                 px(i) = CByte(y) : px(i + 1) = CByte(y) : px(i + 2) = CByte(y)
             Next
-            Runtime.InteropServices.Marshal.Copy(px, 0, data.Scan0, n)
+            Runtime.InteropServices.Marshal.Copy(px, 0, data.Scan0, px.Length)
             bmp.UnlockBits(data)
         End Sub
+
+        ' libgdiplus (Mono) writes no resolution into the files, so it is written here.
+        Private Shared Function BE(v As Long, n As Integer) As Byte()
+            Return Enumerable.Range(0, n).Select(Function(i) CByte((v >> (8 * (n - 1 - i))) And 255)).ToArray()
+        End Function
+
+        Private Shared Function StampDpi(b As Byte(), fmt As SaveFormat, dx As Single, dy As Single) As Byte()
+            Dim l As New List(Of Byte)(b)
+            Dim px = CLng(dx / 0.0254), py = CLng(dy / 0.0254)
+            Select Case fmt
+                Case SaveFormat.Png
+                    Dim body = Text.Encoding.ASCII.GetBytes("pHYs").Concat(BE(px, 4)).Concat(BE(py, 4)).Concat({CByte(1)}).ToArray()
+                    Dim c = &HFFFFFFFFUI
+                    For Each x In body
+                        c = c Xor x
+                        For k = 1 To 8
+                            c = If((c And 1UI) <> 0, (c >> 1) Xor &HEDB88320UI, c >> 1)
+                        Next
+                    Next
+                    l.InsertRange(33, BE(9, 4).Concat(body).Concat(BE(Not c, 4)))
+                Case SaveFormat.Jpeg
+                    Dim i = Text.Encoding.ASCII.GetString(b, 0, System.Math.Min(64, b.Length)).IndexOf("JFIF" & ChrW(0))
+                    If i < 0 Then Exit Select
+                    l(i + 7) = 1
+                    l.RemoveRange(i + 8, 4)
+                    l.InsertRange(i + 8, BE(CLng(dx), 2).Concat(BE(CLng(dy), 2)))
+                Case SaveFormat.Bmp
+                    l.RemoveRange(38, 8)
+                    l.InsertRange(38, BitConverter.GetBytes(CInt(px)).Concat(BitConverter.GetBytes(CInt(py))))
+                Case SaveFormat.Tiff
+                    If b(0) <> &H49 Then Exit Select ' little-endian only, as libgdiplus writes
+                    Dim ifd = BitConverter.ToInt32(b, 4), n = BitConverter.ToUInt16(b, ifd)
+                    Dim entries = Enumerable.Range(0, n).Select(Function(k) b.Skip(ifd + 2 + 12 * k).Take(12).ToArray()).
+                        Where(Function(e) Not {282, 283, 296}.Contains(BitConverter.ToUInt16(e, 0))).ToList()
+                    If l.Count Mod 2 = 1 Then l.Add(0)
+                    Dim rat = l.Count
+                    l.AddRange(BitConverter.GetBytes(CInt(dx)).Concat(BitConverter.GetBytes(1)).Concat(BitConverter.GetBytes(CInt(dy))).Concat(BitConverter.GetBytes(1)))
+                    Dim entry = Function(tag As Integer, typ As Integer, v As Integer) BitConverter.GetBytes(CUShort(tag)).Concat(BitConverter.GetBytes(CUShort(typ))).Concat(BitConverter.GetBytes(1)).Concat(BitConverter.GetBytes(v)).ToArray()
+                    entries.AddRange({entry(282, 5, rat), entry(283, 5, rat + 8), entry(296, 3, 2)})
+                    Dim newIfd = l.Count
+                    l.AddRange(BitConverter.GetBytes(CUShort(entries.Count)))
+                    l.AddRange(entries.OrderBy(Function(e) BitConverter.ToUInt16(e, 0)).SelectMany(Function(e) e))
+                    l.AddRange(b.Skip(ifd + 2 + 12 * n).Take(4))
+                    l.RemoveRange(4, 4)
+                    l.InsertRange(4, BitConverter.GetBytes(newIfd))
+            End Select
+            Return l.ToArray()
+        End Function
     End Class
 End Namespace

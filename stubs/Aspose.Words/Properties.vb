@@ -1,6 +1,6 @@
-' Replacement for Aspose.Words, written for this project: the members its callers use, handing the
-' work on to DocumentFormat.OpenXml. Only Office Open XML is handled; the legacy binary .doc format is
-' not supported (loading a non-OOXML file, or Save with SaveFormat.Doc, throws).
+' Replacement for Aspose.Words written for this project: the members its callers use, handing the work
+' on to DocumentFormat.OpenXml. Only Office Open XML (.docx/.docm/.dotx/.dotm) is handled: the legacy
+' binary .doc format is not supported (loading a non-OOXML file, or Save with SaveFormat.Doc, throws).
 Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Packaging
 Imports EP = DocumentFormat.OpenXml.ExtendedProperties
@@ -14,188 +14,75 @@ Namespace Properties
         ReadOnlyExceptAnnotations = 8
     End Enum
 
-    ''' <summary>Core properties (docProps/core.xml) and extended ones (docProps/app.xml).
-    ''' Setting an empty string removes the property.</summary>
+    ' Core (docProps/core.xml) and extended (docProps/app.xml) properties, read when first
+    ' asked for and written back by Document.Save; an empty value removes the property.
     Public Class BuiltInDocumentProperties
-        Private ReadOnly _d As Document
-        Friend Sub New(d As Document)
-            _d = d
+        Private ReadOnly _pkg As WordprocessingDocument
+        Public Property Title As String
+        Public Property Subject As String
+        Public Property Author As String
+        Public Property Keywords As String
+        Public Property Comments As String
+        Public Property LastSavedBy As String
+        Public Property Category As String
+        Public Property ContentStatus As String
+        Public Property ContentType As String
+        Public Property Company As String
+        Public Property Manager As String
+        Public Property NameOfApplication As String
+        Public Property Template As String
+        Public Property Security As DocumentSecurity
+
+        Friend Sub New(pkg As WordprocessingDocument)
+            _pkg = pkg
+            Dim c = pkg.PackageProperties
+            Title = c.Title : Subject = c.Subject : Author = c.Creator : Keywords = c.Keywords
+            Comments = c.Description : LastSavedBy = c.LastModifiedBy : Category = c.Category
+            ContentStatus = c.ContentStatus : ContentType = c.ContentType
+            Company = App(Of EP.Company)() : Manager = App(Of EP.Manager)()
+            NameOfApplication = App(Of EP.Application)() : Template = App(Of EP.Template)()
+            Integer.TryParse(App(Of EP.DocumentSecurity)(), Security)
         End Sub
 
-        Private ReadOnly Property Core As IPackageProperties
-            Get
-                Return _d.Pkg.PackageProperties
-            End Get
-        End Property
+        ' Empties every property here (statistics such as Pages stay).
+        Public Sub Clear()
+            Title = "" : Subject = "" : Author = "" : Keywords = "" : Comments = "" : LastSavedBy = ""
+            Category = "" : ContentStatus = "" : ContentType = "" : Company = "" : Manager = ""
+            NameOfApplication = "" : Template = "" : Security = DocumentSecurity.None
+        End Sub
 
-        Private Shared Function N(v As String) As String
-            Return If(String.IsNullOrEmpty(v), Nothing, v)
-        End Function
-
-        Private Function GetApp(Of T As OpenXmlLeafTextElement)() As String
-            Dim ep = _d.Pkg.ExtendedFilePropertiesPart
-            If ep Is Nothing OrElse ep.Properties Is Nothing Then Return ""
-            Dim e = ep.Properties.GetFirstChild(Of T)()
-            Return If(e Is Nothing, "", e.Text)
+        Private Function App(Of T As OpenXmlLeafTextElement)() As String
+            Return _pkg.ExtendedFilePropertiesPart?.Properties?.GetFirstChild(Of T)()?.Text
         End Function
 
         Private Sub SetApp(Of T As {OpenXmlLeafTextElement, New})(v As String)
-            Dim ep = _d.Pkg.ExtendedFilePropertiesPart
+            Dim ep = _pkg.ExtendedFilePropertiesPart
             If ep Is Nothing Then
                 If String.IsNullOrEmpty(v) Then Return
-                ep = _d.Pkg.AddExtendedFilePropertiesPart()
+                ep = _pkg.AddExtendedFilePropertiesPart()
             End If
             If ep.Properties Is Nothing Then ep.Properties = New EP.Properties()
             Dim e = ep.Properties.GetFirstChild(Of T)()
             If String.IsNullOrEmpty(v) Then
                 If e IsNot Nothing Then e.Remove()
-                Return
+            Else
+                If e Is Nothing Then e = ep.Properties.AppendChild(New T())
+                e.Text = v
             End If
-            If e Is Nothing Then
-                e = New T()
-                ep.Properties.AppendChild(e)
-            End If
-            e.Text = v
         End Sub
 
-        ''' <summary>Removes the descriptive properties (core ones, and Company, Manager, Template,
-        ''' HyperlinkBase, Security); statistics such as Pages stay.</summary>
-        Public Sub Clear()
-            Dim c = Core
-            c.Title = Nothing : c.Subject = Nothing : c.Creator = Nothing : c.Keywords = Nothing
-            c.Description = Nothing : c.LastModifiedBy = Nothing : c.Category = Nothing
-            c.ContentStatus = Nothing : c.ContentType = Nothing : c.Identifier = Nothing
-            c.Language = Nothing : c.Version = Nothing : c.Revision = Nothing
-            SetApp(Of EP.Company)("") : SetApp(Of EP.Manager)("") : SetApp(Of EP.Template)("")
-            SetApp(Of EP.HyperlinkBase)("") : SetApp(Of EP.DocumentSecurity)("")
-        End Sub
+        Private Shared Function N(v As String) As String
+            Return If(String.IsNullOrEmpty(v), Nothing, v)
+        End Function
 
-        Public Property Title As String
-            Get
-                Return If(Core.Title, "")
-            End Get
-            Set(v As String)
-                Core.Title = N(v)
-            End Set
-        End Property
-        Public Property Subject As String
-            Get
-                Return If(Core.Subject, "")
-            End Get
-            Set(v As String)
-                Core.Subject = N(v)
-            End Set
-        End Property
-        Public Property Author As String
-            Get
-                Return If(Core.Creator, "")
-            End Get
-            Set(v As String)
-                Core.Creator = N(v)
-            End Set
-        End Property
-        Public Property Keywords As String
-            Get
-                Return If(Core.Keywords, "")
-            End Get
-            Set(v As String)
-                Core.Keywords = N(v)
-            End Set
-        End Property
-        Public Property Comments As String
-            Get
-                Return If(Core.Description, "")
-            End Get
-            Set(v As String)
-                Core.Description = N(v)
-            End Set
-        End Property
-        Public Property LastSavedBy As String
-            Get
-                Return If(Core.LastModifiedBy, "")
-            End Get
-            Set(v As String)
-                Core.LastModifiedBy = N(v)
-            End Set
-        End Property
-        Public Property Category As String
-            Get
-                Return If(Core.Category, "")
-            End Get
-            Set(v As String)
-                Core.Category = N(v)
-            End Set
-        End Property
-        Public Property ContentStatus As String
-            Get
-                Return If(Core.ContentStatus, "")
-            End Get
-            Set(v As String)
-                Core.ContentStatus = N(v)
-            End Set
-        End Property
-        Public Property ContentType As String
-            Get
-                Return If(Core.ContentType, "")
-            End Get
-            Set(v As String)
-                Core.ContentType = N(v)
-            End Set
-        End Property
-        Public Property Company As String
-            Get
-                Return GetApp(Of EP.Company)()
-            End Get
-            Set(v As String)
-                SetApp(Of EP.Company)(v)
-            End Set
-        End Property
-        Public Property Manager As String
-            Get
-                Return GetApp(Of EP.Manager)()
-            End Get
-            Set(v As String)
-                SetApp(Of EP.Manager)(v)
-            End Set
-        End Property
-        Public Property NameOfApplication As String
-            Get
-                Return GetApp(Of EP.Application)()
-            End Get
-            Set(v As String)
-                SetApp(Of EP.Application)(v)
-            End Set
-        End Property
-        Public Property Template As String
-            Get
-                Return GetApp(Of EP.Template)()
-            End Get
-            Set(v As String)
-                SetApp(Of EP.Template)(v)
-            End Set
-        End Property
-        Public Property HyperlinkBase As String
-            Get
-                Return GetApp(Of EP.HyperlinkBase)()
-            End Get
-            Set(v As String)
-                SetApp(Of EP.HyperlinkBase)(v)
-            End Set
-        End Property
-        Public Property Security As DocumentSecurity
-            Get
-                Dim n As Integer
-                Integer.TryParse(GetApp(Of EP.DocumentSecurity)(), n)
-                Return CType(n, DocumentSecurity)
-            End Get
-            Set(v As DocumentSecurity)
-                SetApp(Of EP.DocumentSecurity)(CInt(v).ToString())
-            End Set
-        End Property
-        Public ReadOnly Property Pages As Integer
-            Get
-                Return _d.PageCount
-            End Get
-        End Property
+        Friend Sub Flush()
+            Dim c = _pkg.PackageProperties
+            c.Title = N(Title) : c.Subject = N(Subject) : c.Creator = N(Author) : c.Keywords = N(Keywords)
+            c.Description = N(Comments) : c.LastModifiedBy = N(LastSavedBy) : c.Category = N(Category)
+            c.ContentStatus = N(ContentStatus) : c.ContentType = N(ContentType)
+            SetApp(Of EP.Company)(Company) : SetApp(Of EP.Manager)(Manager)
+            SetApp(Of EP.Application)(NameOfApplication) : SetApp(Of EP.Template)(Template)
+            SetApp(Of EP.DocumentSecurity)(If(Security = DocumentSecurity.None AndAlso App(Of EP.DocumentSecurity)() Is Nothing, "", CInt(Security).ToString()))
+        End Sub
     End Class
 End Namespace

@@ -1,6 +1,6 @@
-' Replacement for Aspose.Words, written for this project: the members its callers use, handing the
-' work on to DocumentFormat.OpenXml. Only Office Open XML is handled; the legacy binary .doc format is
-' not supported (loading a non-OOXML file, or Save with SaveFormat.Doc, throws).
+' Replacement for Aspose.Words written for this project: the members its callers use, handing the work
+' on to DocumentFormat.OpenXml. Only Office Open XML (.docx/.docm/.dotx/.dotm) is handled: the legacy
+' binary .doc format is not supported (loading a non-OOXML file, or Save with SaveFormat.Doc, throws).
 Imports System.Text.RegularExpressions
 Imports DocumentFormat.OpenXml
 Imports W = DocumentFormat.OpenXml.Wordprocessing
@@ -25,50 +25,38 @@ Namespace Replacing
         Friend Sub New(node As Node, offset As Integer, m As Match, replacement As String)
             MatchNode = node : MatchOffset = offset : Match = m : Me.Replacement = replacement
         End Sub
-        ''' <summary>The run in which the match starts.</summary>
+        ' The run in which the match starts, and where in its text.
         Public ReadOnly Property MatchNode As Node
-        ''' <summary>Where in MatchNode's text the match starts.</summary>
         Public ReadOnly Property MatchOffset As Integer
         Public ReadOnly Property Match As Match
         Public Property Replacement As String
     End Class
 
     Public Class FindReplaceOptions
-        Public Sub New()
-        End Sub
-        Public Sub New(callback As IReplacingCallback)
-            ReplacingCallback = callback
-        End Sub
-        Public Sub New(direction As FindReplaceDirection)
-            Me.Direction = direction
-        End Sub
-        Public Property Direction As FindReplaceDirection = FindReplaceDirection.Forward
+        Public Property Direction As FindReplaceDirection
         Public Property MatchCase As Boolean
         Public Property FindWholeWordsOnly As Boolean
         Public Property ReplacingCallback As IReplacingCallback
     End Class
 
-    ''' <summary>Finds matches in the text of each run container (paragraph, hyperlink...), so a match
-    ''' may span several runs, and replaces them or hands them to the callback.</summary>
+    ' Matches in the text of each run container (paragraph, hyperlink...), so a match may span
+    ' several runs; each is replaced, or handed to the callback, front to back.
     Friend Module Engine
         Private Function Layout(c As OpenXmlElement, ByRef runs As List(Of W.Run), ByRef starts As List(Of Integer)) As String
             runs = c.Elements(Of W.Run)().ToList()
             starts = New List(Of Integer)
-            Dim sb As New System.Text.StringBuilder()
+            Dim text = ""
             For Each r In runs
-                starts.Add(sb.Length)
-                sb.Append(Run.RunText(r))
+                starts.Add(text.Length)
+                text &= Run.RunText(r)
             Next
-            Return sb.ToString()
+            Return text
         End Function
 
-        ''' <summary>Index of the run holding character pos (inside=True: pos strictly inside it).</summary>
-        Private Function RunAt(runs As List(Of W.Run), starts As List(Of Integer), pos As Integer, inside As Boolean) As Integer
-            For i = 0 To runs.Count - 1
-                Dim len = Run.RunText(runs(i)).Length
-                If If(inside, starts(i) < pos, starts(i) <= pos) AndAlso pos < starts(i) + len Then Return i
-            Next
-            Return -1
+        ' Index of the run holding character pos (strictly=True: pos not at its start).
+        Private Function RunAt(runs As List(Of W.Run), starts As List(Of Integer), pos As Integer, strictly As Boolean) As Integer
+            Return Enumerable.Range(0, runs.Count).Where(Function(i) If(strictly, starts(i) < pos, starts(i) <= pos) AndAlso
+                pos < starts(i) + Run.RunText(runs(i)).Length).DefaultIfEmpty(-1).First()
         End Function
 
         Function Execute(doc As Document, roots As List(Of OpenXmlElement), rx As Regex, replacement As String, opt As FindReplaceOptions) As Integer
@@ -79,31 +67,27 @@ Namespace Replacing
                 If c.Parent Is Nothing Then Continue For
                 Dim runs As List(Of W.Run) = Nothing, starts As List(Of Integer) = Nothing
                 Dim ms = rx.Matches(Layout(c, runs, starts)).Cast(Of Match)().Where(Function(x) x.Length > 0).ToList()
-                If ms.Count = 0 Then Continue For
-                ' Split runs where matches end, so each later match starts in a run that handling an
-                ' earlier one (here or in the callback) leaves alone.
+                ' Split runs where matches end, so each later match starts in a run that the handling of
+                ' an earlier one (here or in the callback) leaves alone.
                 For Each m In ms
                     Layout(c, runs, starts)
                     Dim i = RunAt(runs, starts, m.Index + m.Length, True)
-                    If i >= 0 Then
-                        Dim t = Run.RunText(runs(i)), cut = m.Index + m.Length - starts(i)
-                        Dim after = CType(runs(i).CloneNode(True), W.Run)
-                        Run.SetText(after, t.Substring(cut))
-                        Run.SetText(runs(i), t.Substring(0, cut))
-                        runs(i).InsertAfterSelf(after)
-                    End If
+                    If i < 0 Then Continue For
+                    Dim t = Run.RunText(runs(i)), cut = m.Index + m.Length - starts(i)
+                    Dim after = CType(runs(i).CloneNode(True), W.Run)
+                    Run.SetText(after, t.Substring(cut))
+                    Run.SetText(runs(i), t.Substring(0, cut))
+                    runs(i).InsertAfterSelf(after)
                 Next
                 Layout(c, runs, starts)
                 Dim at = ms.Select(Function(m) RunAt(runs, starts, m.Index, False)).ToList()
                 Dim firsts = at.Select(Function(i) runs(i)).ToList()
-                Dim offs = ms.Select(Function(m, k) m.Index - starts(at(k))).ToList()
                 For k = 0 To ms.Count - 1
-                    Dim args As New ReplacingArgs(New Global.Aspose.Words.Run(doc, firsts(k)), offs(k), ms(k), replacement)
-                    Dim act = ReplaceAction.Replace
-                    If opt.ReplacingCallback IsNot Nothing Then act = opt.ReplacingCallback.Replacing(args)
+                    Dim args As New ReplacingArgs(Node.Wrap(doc, firsts(k)), ms(k).Index - starts(at(k)), ms(k), replacement)
+                    Dim act = If(opt.ReplacingCallback Is Nothing, ReplaceAction.Replace, opt.ReplacingCallback.Replacing(args))
                     If act = ReplaceAction.Stop Then Return count
                     If act = ReplaceAction.Replace Then
-                        Put(firsts(k), offs(k), ms(k).Length, If(args.Replacement, ""))
+                        Put(firsts(k), args.MatchOffset, ms(k).Length, If(args.Replacement, ""))
                         count += 1
                     End If
                 Next
@@ -111,20 +95,16 @@ Namespace Replacing
             Return count
         End Function
 
-        ''' <summary>Writes repl over len characters from offset off in run r and the runs after it.</summary>
+        ' Writes repl over len characters from offset off of run r and the runs after it.
         Private Sub Put(r As W.Run, off As Integer, len As Integer, repl As String)
             Dim t = Run.RunText(r)
-            If off + len <= t.Length Then
-                Run.SetText(r, t.Substring(0, off) & repl & t.Substring(off + len))
-                Return
-            End If
-            Run.SetText(r, t.Substring(0, off) & repl)
-            Dim left = len - (t.Length - off)
+            Dim left = off + len - t.Length
+            Run.SetText(r, t.Substring(0, off) & repl & If(left < 0, t.Substring(off + len), ""))
             Dim nx = r.NextSibling()
             While left > 0 AndAlso nx IsNot Nothing
                 If TypeOf nx Is W.Run Then
                     t = Run.RunText(nx)
-                    Dim cut = Math.Min(left, t.Length)
+                    Dim cut = System.Math.Min(left, t.Length)
                     Run.SetText(nx, t.Substring(cut))
                     left -= cut
                 End If

@@ -8,7 +8,7 @@ Imports W = DocumentFormat.OpenXml.Wordprocessing
 ''' </summary>
 Module Worker
     Public Const AppTitle = "DCDocBatDo"
-    Public ReadOnly ExeDir As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+    Public ReadOnly ExeDir As String = Path.GetDirectoryName(GetType(Worker).Assembly.Location)
 
     ''' <summary>
     ''' The 23 fields of a plain run over ListFile; Changes sets fields by index.

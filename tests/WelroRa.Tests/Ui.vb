@@ -12,7 +12,7 @@ Module Ui
     Public ReadOnly Messages As New List(Of String)
     ''' <summary>The answer given to the next message boxes.</summary>
     Public Answer As DialogResult = DialogResult.OK
-    ''' <summary>Forms to close as soon as they show modally, by name.</summary>
+    ''' <summary>Forms to close as soon as they show modally, by name or by type name (Mono's file dialogs are a "DialogForm").</summary>
     Public ReadOnly CloseWhenShown As New List(Of String)
 
     Private Function StartUi() As Thread
@@ -34,7 +34,7 @@ Module Ui
             If F.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(F.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F))
                 F.DialogResult = Answer
-            ElseIf F.Modal AndAlso CloseWhenShown.Contains(F.Name) Then
+            ElseIf F.Modal AndAlso (CloseWhenShown.Contains(F.Name) OrElse CloseWhenShown.Contains(F.GetType().Name)) Then
                 F.Close()
             End If
         Next

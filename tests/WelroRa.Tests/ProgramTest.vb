@@ -1,0 +1,102 @@
+Imports System.IO
+Imports System.Reflection
+Imports WelroRa
+
+''' <summary>
+''' Base of the main program's window tests: each test gets a program folder of its own (AppPath,
+''' holding a copy of ProgramInfos.dll), no saved settings, the shared state as at start and the
+''' main window shown. Forms are closed and the folder removed afterwards.
+''' </summary>
+Public MustInherit Class ProgramTest
+    Implements IDisposable
+
+    Protected ReadOnly AppDir As String = Path.Combine(Path.GetTempPath(), "WelroRaT" & Guid.NewGuid().ToString("N").Substring(0, 8))
+
+    Friend Shared ReadOnly Property Fm As WelroRa.My.MyProject.MyForms
+        Get
+            Return WelroRa.My.MyProject.Forms
+        End Get
+    End Property
+
+    Protected Sub New()
+        Directory.CreateDirectory(AppDir)
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Form1).Assembly.Location), "ProgramInfos.dll"), Path.Combine(AppDir, "ProgramInfos.dll"))
+        Try
+            DeleteSetting("DCDocBatDo")
+        Catch
+        End Try
+        AppPath = AppDir : ChrgPath = AppDir : AppPur = Path.Combine(AppDir, "ProgramInfos.docx")
+        HasRegStr = "" : MDTPpr = "" : NetRegMode = False : HasRegHere = False : HasBeenCrk = False
+        Haslogin = False : HasLoginOk = False : CloseAll = False : VLD = False : VIPVld = False
+        PubVer = False : ChangeReg = False : LowVersion = False : UseLowMode = False : DspRegFlag = True
+        RegType = 0 : RegDTType = 0 : CustRegType = 0 : CustomRegSum = 0 : UType = 0 : TotalPrice = 0
+        MonPrice = 288 : HalfYearPrice = 688 : FullYearPrice = 998 : LongPrice = 6000
+        Ui.Messages.Clear() : Ui.Answer = DialogResult.OK
+        OnUi(Sub() Fm.Form1.Show())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        OnUi(Sub()
+                 Fm.FLogin = Nothing : Fm.FReg = Nothing : Fm.FAbout = Nothing : Fm.Form1 = Nothing
+             End Sub)
+        Try
+            Directory.Delete(AppDir, True)
+            ' System.Drawing writes AppPath & "\Tmp.jpg" as a file of that name beside the folder.
+            For Each F In Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(AppDir) & "*")
+                File.Delete(F)
+            Next
+        Catch
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Sets the release date in Form1.TV to the program file's date moved by Days, as the login
+    ''' compares them (the test runner is the program file here).
+    ''' </summary>
+    Protected Shared Sub SetRelease(ByVal Days As Integer)
+        Fm.Form1.TV.Text = "1.0.0|" & FileDateTime(Application.ExecutablePath).AddDays(Days).ToString("yyyy-MM-dd")
+    End Sub
+
+    ''' <summary>Raises a control's mouse event the way a click of the user does (OnClick, OnDoubleClick).</summary>
+    Protected Shared Sub Raise(ByVal C As Control, ByVal OnEvent As String)
+        GetType(Control).GetMethod(OnEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(C, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Runs Open, which shows F modally, runs Work once F is shown and then closes F unless it is
+    ''' gone already; a failure of Work is passed on after Open returns.
+    ''' </summary>
+    Protected Shared Sub Modal(ByVal F As Form, ByVal Open As Action, ByVal Work As Action)
+        Dim Failure As Exception = Nothing, Shown As Boolean
+        Dim H As EventHandler = Sub(s, e)
+                                    Shown = True
+                                    Try
+                                        Work()
+                                    Catch ex As Exception
+                                        Failure = ex
+                                    Finally
+                                        If Not F.IsDisposed Then F.Close()
+                                    End Try
+                                End Sub
+        AddHandler F.Shown, H
+        Try
+            Open()
+        Finally
+            RemoveHandler F.Shown, H
+        End Try
+        If Failure IsNot Nothing Then Throw New Exception("while " & F.Name & " was shown", Failure)
+        If Not Shown Then Throw New Exception(F.Name & " was not shown")
+    End Sub
+
+    ''' <summary>Opens FLogin as the main window's login button does and runs Work in it.</summary>
+    Friend Shared Sub InLogin(ByVal Work As Action(Of FLogin))
+        Dim F = Fm.FLogin
+        Modal(F, Sub() Fm.Form1.BLogin.PerformClick(), Sub() Work(F))
+    End Sub
+
+    ''' <summary>Opens FReg as a double-click on the main window's LReg does and runs Work in it.</summary>
+    Friend Shared Sub InReg(ByVal Work As Action(Of FReg))
+        Dim F = Fm.FReg
+        Modal(F, Sub() Raise(Fm.Form1.LReg, "OnDoubleClick"), Sub() Work(F))
+    End Sub
+End Class
