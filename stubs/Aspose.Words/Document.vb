@@ -265,6 +265,15 @@ Public Class Document
         ms.Write(bytes, 0, bytes.Length)
         ms.Position = 0
         Pkg = WordprocessingDocument.Open(ms, True)
+        If Pkg.CoreFilePropertiesPart Is Nothing Then
+            ' The built-in properties are written only into a core properties part that the
+            ' package already had when it was opened.
+            Using Xml As New MemoryStream(Text.Encoding.UTF8.GetBytes("<cp:coreProperties xmlns:cp=""http://schemas.openxmlformats.org/package/2006/metadata/core-properties""/>"))
+                Pkg.AddCoreFilePropertiesPart().FeedData(Xml)
+            End Using
+            Pkg.Dispose()
+            Pkg = WordprocessingDocument.Open(New MemoryStream(ms.ToArray()), True)
+        End If
         El = Pkg.MainDocumentPart.Document
         Doc = Me
     End Sub
