@@ -46,7 +46,8 @@ Public Class FPre
         OldY = e.Y
         spx = e.X
         spy = e.Y
-        If e.Button = Windows.Forms.MouseButtons.Left Then LPre.Visible = True
+        ' The box starts at the press point; MouseMove measures its size from there.
+        If e.Button = Windows.Forms.MouseButtons.Left Then LPre.Location = New Point(e.X, e.Y) : LPre.Visible = True
 
 
     End Sub

@@ -100,6 +100,7 @@ Module ModPublic
     ''' Opens a file with its program, as the shell does; more than 32 on success.
     ''' </summary>
     Public Function ShellExecute(ByVal hwnd As Long, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Long) As Long
+        If lpDirectory <> "" AndAlso Not IO.Path.IsPathRooted(lpFile) Then lpFile = IO.Path.Combine(lpDirectory, lpFile)
         Try
             Process.Start(New ProcessStartInfo(lpFile, lpParameters) With {.UseShellExecute = True, .WorkingDirectory = lpDirectory})
             Return 42

@@ -9,6 +9,12 @@ Public MustInherit Class Scratch
 
     Protected ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "WrScr" & Guid.NewGuid().ToString("N").Substring(0, 8))
 
+    Friend Shared ReadOnly Property Fm As WelroRa.My.MyProject.MyForms
+        Get
+            Return WelroRa.My.MyProject.Forms
+        End Get
+    End Property
+
     Protected Sub New()
         Directory.CreateDirectory(Dir)
         WelroRa.ModPublic.AppPath = Dir
@@ -25,7 +31,6 @@ Public MustInherit Class Scratch
 
     Public Sub Dispose() Implements IDisposable.Dispose
         OnUi(Sub()
-                 Dim Fm = WelroRa.My.MyProject.Forms
                  Fm.FPre = Nothing : Fm.FFileMove = Nothing : Fm.Form1 = Nothing
              End Sub)
         WelroRa.ModPublic.DupOk = False
