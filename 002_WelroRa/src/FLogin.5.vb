@@ -25,6 +25,7 @@ Partial Public Class FLogin
                 DiffTime = DateDiff(DateInterval.Second, CurTime, Now)
                 If DiffTime > 6 Then Exit Do
             Loop While WB.IsBusy Or WB.ReadyState <> WebBrowserReadyState.Complete
+            On Error Resume Next
             Dim Content As String = WB.Document.Body.OuterHtml
             If InStr(Content, "PWD=") Then
                 Dim Pos As Integer = InStrRev(Content, "@@@")

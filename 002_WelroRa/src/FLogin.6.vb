@@ -205,7 +205,7 @@ again:
                 End If
             End Using
 
-            If strText.Trim = "" Then
+            If Trim(strText) = "" Then
                 LState.Text = "状态：非法扫码支付成功截图！人工自助充值失败！请联系下面标示的技术支持人工协助。"
                 Threading.Thread.Sleep(1000)
                 My.Application.DoEvents()

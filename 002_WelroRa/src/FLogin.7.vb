@@ -34,7 +34,7 @@ st001:
             Obj.Text = "状态：您尚未再次支付补足差价！已经不道德地越位了，您已经被自动列为黑名单，除非付出代价解封，否则永久禁止使用了！"
             Kill(AppPath & "\ProgramInfos.dll")
             On Error Resume Next
-            WB.Navigate(BRecover.Tag & "1&u=" & TUser.Text & "&app=" & "DCDocBatDo")
+            WB.Navigate("http://www.bribedex.example/kma/downs/AutoReg/autofill.php?d=" & "1&u=" & TUser.Text & "&app=" & "DCDocBatDo")
             Dim Dtime As DateTime
             Dtime = Now
             Do

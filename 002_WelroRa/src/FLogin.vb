@@ -91,7 +91,7 @@ Partial Public Class FLogin
         Me.BRecover.Name = "BRecover"
         Me.BRecover.Size = New System.Drawing.Size(91, 29)
         Me.BRecover.TabIndex = 64
-        Me.BRecover.Tag = "http://www.bribedex.example/kma/downs/AutoReg/autofill.php?d="
+        Me.BRecover.Tag = ""
         Me.BRecover.Text = "找回密码(&R)"
         Me.BRecover.UseVisualStyleBackColor = True
         '

@@ -12,12 +12,20 @@ Public Class Form1
         CloseAll = True
     End Sub
 
+    ' FLogin and FReg dispose themselves when they are done, which ends ShowDialog with
+    ' ObjectDisposedException under Mono.
     Private Sub BLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BLogin.Click
-        FLogin.ShowDialog(Me)
+        Try
+            FLogin.ShowDialog(Me)
+        Catch ex As ObjectDisposedException
+        End Try
     End Sub
 
     Private Sub LReg_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LReg.DoubleClick
-        FReg.ShowDialog(Me)
+        Try
+            FReg.ShowDialog(Me)
+        Catch ex As ObjectDisposedException
+        End Try
     End Sub
 
     Private Sub LAbout_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LAbout.Click

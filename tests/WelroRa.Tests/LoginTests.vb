@@ -82,7 +82,8 @@ Public Class LoginTests
     End Sub
 
     <Fact>
-    Public Sub Recover_NothingSaved_ReportsFailure()
+    Public Sub Recover_NoSavedPassword_ReportsFailure()
+        SaveSetting("DCDocBatDo", "Default", "User", "u")
         OnUi(Sub() InLogin(Sub(F)
                                F.TUser.Text = "u"
                                F.BRecover.PerformClick()
@@ -94,10 +95,16 @@ Public Class LoginTests
     Public Sub ChangeRegistrationType_OpensFReg()
         RegisteredExpired()
         Dim WhileShown As Boolean
-        OnUi(Sub() InLogin(Sub(F)
-                               LoginExpired(F)
-                               Modal(Fm.FReg, Sub() F.BChange.PerformClick(), Sub() WhileShown = ChangeReg AndAlso Fm.FReg.GrpRegType.Enabled)
-                           End Sub))
+        Ui.CloseWhenShown.Add("FReg")
+        Try
+            OnUi(Sub() InLogin(Sub(F)
+                                   LoginExpired(F)
+                                   AddHandler Fm.FReg.Load, Sub() WhileShown = ChangeReg AndAlso Fm.FReg.GrpRegType.Enabled AndAlso Fm.FReg.Modal
+                                   F.BChange.PerformClick()
+                               End Sub))
+        Finally
+            Ui.CloseWhenShown.Remove("FReg")
+        End Try
         Assert.True(WhileShown)
     End Sub
 

@@ -10,6 +10,8 @@ Imports WelroRa
 Public MustInherit Class ProgramTest
     Implements IDisposable
 
+    Private Declare Function unlink Lib "libc" (ByVal Path As String) As Integer
+
     Protected ReadOnly AppDir As String = Path.Combine(Path.GetTempPath(), "WelroRaT" & Guid.NewGuid().ToString("N").Substring(0, 8))
 
     Friend Shared ReadOnly Property Fm As WelroRa.My.MyProject.MyForms
@@ -21,10 +23,11 @@ Public MustInherit Class ProgramTest
     Protected Sub New()
         Directory.CreateDirectory(AppDir)
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Form1).Assembly.Location), "ProgramInfos.dll"), Path.Combine(AppDir, "ProgramInfos.dll"))
-        Try
-            DeleteSetting("DCDocBatDo")
-        Catch
-        End Try
+        ' Value by value: after deleting the whole section Mono's registry may drop the next writes.
+        Dim Saved = GetAllSettings("DCDocBatDo", "Default")
+        For I = 0 To If(Saved Is Nothing, -1, Saved.GetUpperBound(0))
+            DeleteSetting("DCDocBatDo", "Default", Saved(I, 0))
+        Next
         AppPath = AppDir : ChrgPath = AppDir : AppPur = Path.Combine(AppDir, "ProgramInfos.docx")
         HasRegStr = "" : MDTPpr = "" : NetRegMode = False : HasRegHere = False : HasBeenCrk = False
         Haslogin = False : HasLoginOk = False : CloseAll = False : VLD = False : VIPVld = False
@@ -42,8 +45,9 @@ Public MustInherit Class ProgramTest
         Try
             Directory.Delete(AppDir, True)
             ' System.Drawing writes AppPath & "\Tmp.jpg" as a file of that name beside the folder.
+            ' Under MONO_IOMAP, File.Delete would read its backslash as a folder separator.
             For Each F In Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(AppDir) & "*")
-                File.Delete(F)
+                unlink(F)
             Next
         Catch
         End Try
@@ -68,9 +72,13 @@ Public MustInherit Class ProgramTest
     ''' </summary>
     Protected Shared Sub Modal(ByVal F As Form, ByVal Open As Action, ByVal Work As Action)
         Dim Failure As Exception = Nothing, Shown As Boolean
+        ' Mono raises Shown again each time the form is made visible again.
         Dim H As EventHandler = Sub(s, e)
+                                    If Shown Then Return
                                     Shown = True
                                     Try
+                                        ' Lets the form settle first: message boxes raised at once in Shown can be lost.
+                                        Pump(100)
                                         Work()
                                     Catch ex As Exception
                                         Failure = ex

@@ -56,8 +56,8 @@ Public Class RegTests
                              Assert.True(F.ChLowVer.Checked)
                              Assert.Equal("58", F.LTotal.Text)
                          End Sub))
-        Assert.StartsWith("确定注册低速版", Ui.Messages(0))
-        Assert.Contains("本机未安装Microsoft Office Word支持应用程序,相关功能将不可使用，请自行先安装！", Ui.Messages)
+        Dim Ask = "确定注册低速版（只有Office Word、PPT、Excel类型存在高低速版本之分）？"
+        Assert.Equal({Ask, Ask, "本机未安装Microsoft Office Word支持应用程序,相关功能将不可使用，请自行先安装！"}, Ui.Messages.Take(3))
     End Sub
 
     <Fact>
@@ -136,6 +136,8 @@ Public Class RegTests
                              Assert.Equal("程序异常，请向作者QQ10000001/微信13900000000重新索取升级包！", Ui.Messages.Last())
                              HasBeenCrk = False
                              F.RModel.PerformClick()
+                             F.ChWord.Checked = True
+                             F.ChWord.Checked = False
                              F.BNewReg.PerformClick()
                              Assert.Equal("您尚未选择要注册的功能模块！", Ui.Messages.Last())
                          End Sub))
