@@ -94,6 +94,8 @@ Partial Public Class FLogin
         
         BCharge.Text = "充 值【额度>=￥" + CStr(Sum) + "】(&C)"
         HasWeb = mDownloadFile("http://www.vendor-site.example/downs/Info.txt", AppPath + "\Info.txt")
+        ' A browser that cannot navigate must not stop the checks below.
+        On Error Resume Next
         If HasWeb = False Then
             WB.Navigate("http://" + HostIP + "/downs/Time.php")
         Else
