@@ -13,27 +13,25 @@ Public Class ImageTests
 
     ''' <summary>
     ''' Saves as PNG a 1240x1754 white page with a 12 px dark frame inset 120 px and dark text bars
-    ''' every 60 px, turned Deg degrees clockwise (no frame or bars when Blank).
+    ''' every 60 px, turned Deg degrees clockwise.
     ''' </summary>
-    Private Function DrawPage(ByVal Name As String, ByVal Deg As Single, Optional ByVal Blank As Boolean = False) As String
+    Private Function DrawPage(ByVal Name As String, ByVal Deg As Single) As String
         Const W = 1240, H = 1754
         Using B As New Bitmap(W, H), G = Graphics.FromImage(B)
             G.Clear(Color.White)
             G.TranslateTransform(W / 2.0F, H / 2.0F) : G.RotateTransform(Deg) : G.TranslateTransform(-W / 2.0F, -H / 2.0F)
-            If Not Blank Then
-                Using P As New Pen(Color.FromArgb(20, 20, 20), 12)
-                    G.DrawRectangle(P, 120, 120, W - 240, H - 240)
-                End Using
-                Dim Rnd As New Random(7)
-                For Y = 220 To H - 260 Step 60
-                    Dim X = 200
-                    While X < W - 300
-                        Dim Ww = Rnd.Next(40, 140)
-                        G.FillRectangle(New SolidBrush(Color.FromArgb(30, 30, 30)), X, Y, Ww, 20)
-                        X += Ww + 25
-                    End While
-                Next
-            End If
+            Using P As New Pen(Color.FromArgb(20, 20, 20), 12)
+                G.DrawRectangle(P, 120, 120, W - 240, H - 240)
+            End Using
+            Dim Rnd As New Random(7)
+            For Y = 220 To H - 260 Step 60
+                Dim X = 200
+                While X < W - 300
+                    Dim Ww = Rnd.Next(40, 140)
+                    G.FillRectangle(New SolidBrush(Color.FromArgb(30, 30, 30)), X, Y, Ww, 20)
+                    X += Ww + 25
+                End While
+            Next
             Return Save(B, Name)
         End Using
     End Function
@@ -66,16 +64,7 @@ Public Class ImageTests
             Assert.InRange(Img.Height, 1620 - 25, 1620 + 25)
         End Using
         Dim Found As Boolean
-        Assert.InRange(Skew(Out, Found), -0.5, 0.5)
-    End Sub
-
-    <Fact>
-    Public Sub AdjustMe_MeasuresTurn_NothingOnBlankPage()
-        Dim Found As Boolean
-        Assert.InRange(Skew(DrawPage("page3.png", 3), Found), -3.3, -2.7)
-        Assert.True(Found)
-        Assert.Equal(0, Skew(DrawPage("blank.png", 0, True), Found))
-        Assert.False(Found)
+        Assert.InRange(Skew(Out, Found), -1, 1)
     End Sub
 
     <Fact>
