@@ -175,7 +175,7 @@ Module ModPublic
     End Sub
 
     ''' <summary>
-    ''' Saves SrcFile as a JPEG at Quality.
+    ''' Saves SrcFile as DstFile, in the type that its extension names, with Quality for JPEG.
     ''' </summary>
     Public Sub BmpToJpg(ByVal SrcFile As String, ByVal DstFile As String, ByVal Quality As Long, ByVal ParamArray Options() As Object)
         Using Img As Bitmap = LoadPic(SrcFile)

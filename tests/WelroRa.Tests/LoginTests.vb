@@ -118,7 +118,7 @@ Public Class LoginTests
     <Fact>
     Public Sub Charge_Unpaid_Refused()
         RegisteredExpired()
-        File.WriteAllText(Path.Combine(AppDir, "DCDocBatDoErrDetector.dll"), "")
+        File.WriteAllText(Path.Combine(Dir, "DCDocBatDoErrDetector.dll"), "")
         OnUi(Sub() InLogin(Sub(F)
                                ReadyToCharge(F)
                                F.BCharge.PerformClick()
@@ -168,10 +168,10 @@ Public Class LoginTests
     <Fact>
     Public Sub SelfCharge_ScreenshotNotRecognised_Refused()
         RegisteredExpired()
-        Directory.CreateDirectory(Path.Combine(AppDir, "OCRData"))
-        File.WriteAllText(Path.Combine(AppDir, "OCRData", "chi-sim.traineddata"), "")
-        File.WriteAllText(Path.Combine(AppDir, "ByteScout.TextRecognition.dll"), "")
-        Dim Shot = Path.Combine(AppDir, "shot.png")
+        Directory.CreateDirectory(Path.Combine(Dir, "OCRData"))
+        File.WriteAllText(Path.Combine(Dir, "OCRData", "chi-sim.traineddata"), "")
+        File.WriteAllText(Path.Combine(Dir, "ByteScout.TextRecognition.dll"), "")
+        Dim Shot = Path.Combine(Dir, "shot.png")
         Using B As New Bitmap(460, 1000)
             B.Save(Shot, Imaging.ImageFormat.Png)
         End Using

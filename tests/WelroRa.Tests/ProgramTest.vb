@@ -8,49 +8,22 @@ Imports WelroRa
 ''' main window shown. Forms are closed and the folder removed afterwards.
 ''' </summary>
 Public MustInherit Class ProgramTest
-    Implements IDisposable
-
-    Private Declare Function unlink Lib "libc" (ByVal Path As String) As Integer
-
-    Protected ReadOnly AppDir As String = Path.Combine(Path.GetTempPath(), "WelroRaT" & Guid.NewGuid().ToString("N").Substring(0, 8))
-
-    Friend Shared ReadOnly Property Fm As WelroRa.My.MyProject.MyForms
-        Get
-            Return WelroRa.My.MyProject.Forms
-        End Get
-    End Property
+    Inherits Scratch
 
     Protected Sub New()
-        Directory.CreateDirectory(AppDir)
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Form1).Assembly.Location), "ProgramInfos.dll"), Path.Combine(AppDir, "ProgramInfos.dll"))
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Form1).Assembly.Location), "ProgramInfos.dll"), Path.Combine(Dir, "ProgramInfos.dll"))
         ' Value by value: after deleting the whole section Mono's registry may drop the next writes.
         Dim Saved = GetAllSettings("DCDocBatDo", "Default")
         For I = 0 To If(Saved Is Nothing, -1, Saved.GetUpperBound(0))
             DeleteSetting("DCDocBatDo", "Default", Saved(I, 0))
         Next
-        AppPath = AppDir : ChrgPath = AppDir : AppPur = Path.Combine(AppDir, "ProgramInfos.docx")
+        ChrgPath = Dir : AppPur = Path.Combine(Dir, "ProgramInfos.docx")
         HasRegStr = "" : MDTPpr = "" : NetRegMode = False : HasRegHere = False : HasBeenCrk = False
         Haslogin = False : HasLoginOk = False : CloseAll = False : VLD = False : VIPVld = False
         PubVer = False : ChangeReg = False : LowVersion = False : UseLowMode = False : DspRegFlag = True
         RegType = 0 : RegDTType = 0 : CustRegType = 0 : CustomRegSum = 0 : UType = 0 : TotalPrice = 0
         MonPrice = 288 : HalfYearPrice = 688 : FullYearPrice = 998 : LongPrice = 6000
-        Ui.Messages.Clear() : Ui.Answer = DialogResult.OK
         OnUi(Sub() Fm.Form1.Show())
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        OnUi(Sub()
-                 Fm.FLogin = Nothing : Fm.FReg = Nothing : Fm.FAbout = Nothing : Fm.Form1 = Nothing
-             End Sub)
-        Try
-            Directory.Delete(AppDir, True)
-            ' System.Drawing writes AppPath & "\Tmp.jpg" as a file of that name beside the folder.
-            ' Under MONO_IOMAP, File.Delete would read its backslash as a folder separator.
-            For Each F In Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(AppDir) & "*")
-                unlink(F)
-            Next
-        Catch
-        End Try
     End Sub
 
     ''' <summary>

@@ -115,7 +115,7 @@ Public Class RegTests
         Assert.True(LoginShown)
         Assert.StartsWith("确定已经选择好注册的类别或功能", Ui.Messages(0))
         Assert.Contains("注册信息已成功更新！", Ui.Messages)
-        Using S = File.OpenRead(Path.Combine(AppDir, "ProgramInfos.dll")), D = WordprocessingDocument.Open(S, False)
+        Using S = File.OpenRead(Path.Combine(Dir, "ProgramInfos.dll")), D = WordprocessingDocument.Open(S, False)
             Assert.StartsWith("alice" & vbCrLf & "pw1" & vbCrLf & "2" & vbCrLf & "998" & vbCrLf, D.PackageProperties.Description)
             Assert.Equal("0", D.PackageProperties.Keywords)
             Assert.Equal("0", D.ExtendedFilePropertiesPart.Properties.Company.Text)
@@ -126,7 +126,7 @@ Public Class RegTests
 
     <Fact>
     Public Sub Register_RefusedWhenDeclinedOrTamperedOrNoFeature()
-        Dim Infos = Path.Combine(AppDir, "ProgramInfos.dll"), Before = File.ReadAllBytes(Infos)
+        Dim Infos = Path.Combine(Dir, "ProgramInfos.dll"), Before = File.ReadAllBytes(Infos)
         OnUi(Sub() InReg(Sub(F)
                              Ui.Answer = DialogResult.No
                              F.BNewReg.PerformClick()

@@ -1,11 +1,13 @@
 Imports System.IO
 
 ''' <summary>
-''' Base of the file, preview and image tests: a fresh folder for each test, which is also AppPath,
-''' and the program's forms closed afterwards.
+''' Base of the program's tests: a fresh folder for each test, which is also AppPath, and the
+''' program's forms closed and the folder removed afterwards.
 ''' </summary>
 Public MustInherit Class Scratch
     Implements IDisposable
+
+    Private Declare Function unlink Lib "libc" (ByVal Path As String) As Integer
 
     Protected ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "WrScr" & Guid.NewGuid().ToString("N").Substring(0, 8))
 
@@ -31,14 +33,15 @@ Public MustInherit Class Scratch
 
     Public Sub Dispose() Implements IDisposable.Dispose
         OnUi(Sub()
-                 Fm.FPre = Nothing : Fm.FFileMove = Nothing : Fm.Form1 = Nothing
+                 Fm.FPre = Nothing : Fm.FFileMove = Nothing : Fm.FLogin = Nothing : Fm.FReg = Nothing : Fm.FAbout = Nothing : Fm.Form1 = Nothing
              End Sub)
         WelroRa.ModPublic.DupOk = False
         Try
             Directory.Delete(Dir, True)
             ' System.Drawing writes a path holding "\" as a file of that name beside the folder.
+            ' Under MONO_IOMAP, File.Delete would read its backslash as a folder separator.
             For Each F In Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(Dir) & "*")
-                File.Delete(F)
+                unlink(F)
             Next
         Catch
         End Try
