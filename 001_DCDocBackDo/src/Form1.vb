@@ -540,7 +540,7 @@ rp:
                     ff = "gif"
                 Else
                     imageOptions = New ImageSaveOptions(SaveFormat.Bmp)
-                    ff = "png"
+                    ff = "bmp"
                 End If
                 ' When both are set, grayscale wins over black and white.
                 If ToGray = True Then

@@ -136,9 +136,10 @@ Public Class WorkerTests
     <Fact>
     Public Sub GreyWinsOverBlackAndWhite()
         Using Grey As New Bitmap(New MemoryStream(File.ReadAllBytes(Extract("png", "True", "True")))),
-              BW As New Bitmap(New MemoryStream(File.ReadAllBytes(Extract("png", "False", "True"))))
+              BW As New Bitmap(New MemoryStream(File.ReadAllBytes(Extract("bmp", "False", "True"))))
             Dim G = Grey.GetPixel(1, 1)
             Assert.True(G.R = G.G And G.G = G.B And G.R > 20 And G.R < 235)
+            Assert.Equal(Imaging.ImageFormat.Bmp.Guid, BW.RawFormat.Guid)
             Dim C = BW.GetPixel(1, 1)
             Assert.True(C.R = C.G And C.G = C.B And (C.R = 0 Or C.R = 255))
         End Using
