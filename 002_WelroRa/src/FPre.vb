@@ -253,11 +253,12 @@ Public Class FPre
             ZoomPic(AppPath & "\Tmp.jpeg", AppPath & "\Tmp.jpeg", wid, hei)
         End If
         On Error Resume Next
-        PictureBox1.ImageLocation = AppPath & "\Tmp.jpeg"
+        ' Load reads the picture before it returns (ImageLocation would load it in the background and
+        ' leave the loading picture's size to the lines below).
+        PictureBox1.Load(IO.Path.GetFullPath(AppPath & "\Tmp.jpeg"))
         PictureBox1.Refresh()
-        ' The form is resized to the picture, plus 30 pixels of height.
-        Me.Width = PictureBox1.Width
-        Me.Height = PictureBox1.Height + 30
+        ' The form is resized so that its client area holds the whole picture.
+        Me.ClientSize = New Size(PictureBox1.Right, PictureBox1.Bottom)
         My.Application.DoEvents()
         LPre.Image.Dispose()
         LPre.Image = Nothing

@@ -68,8 +68,16 @@ Public Class PdfPreTests
                  Assert.InRange(Pic.Height, 1, ScreenH * 0.8 + 1)
                  Assert.True(Math.Abs(Pic.Width - ScreenW * 0.8) <= 1 OrElse Math.Abs(Pic.Height - ScreenH * 0.8) <= 1)
                  Assert.InRange(Pic.Width / Pic.Height, 595 / 842 - 0.02, 595 / 842 + 0.02)
-                 ' Page 2 is the black one.
+                 ' Page 2 is the black one, and the window shows all of it: its client area holds the
+                 ' whole picture, and the screen is dark at the picture's middle.
                  Assert.True(CType(Pic.Image, Bitmap).GetPixel(Pic.Width \ 2, Pic.Height \ 2).GetBrightness() < 0.2)
+                 Assert.True(Fm.FPre.ClientRectangle.Contains(Pic.Bounds))
+                 Using Shot As New Bitmap(1, 1)
+                     Using G = Graphics.FromImage(Shot)
+                         G.CopyFromScreen(Pic.PointToScreen(New Point(Pic.Width \ 2, Pic.Height \ 2)), Point.Empty, Shot.Size)
+                     End Using
+                     Assert.True(Shot.GetPixel(0, 0).GetBrightness() < 0.2)
+                 End Using
              End Sub)
     End Sub
 
