@@ -215,8 +215,8 @@ ByVal cchBuffer As Integer) As Integer
             SaveSetting(AppTitle, "Default", "BackDo", k & "/" & DoCount)
             If ContinueMode = True Then
                 ' Waits until ContinueDo names an existing file that differs from the last one
-                ' processed, so the same path sent twice in a row runs once. It stops waiting when
-                ' ContinueDoMode is cleared.
+                ' processed, so the same path sent twice in a row runs once. It stops waiting, with
+                ' no file to process, when ContinueDoMode is cleared.
                 While 1
                     ' The default value holds a tab, so the split always yields two fields and
                     ' Dojr(1) exists even when the ContinueDo key has not been written yet.
@@ -228,6 +228,7 @@ ByVal cchBuffer As Integer) As Integer
                         Exit While
                     End If
                     If GetSetting(AppTitle, "Default", "ContinueDoMode", "") = "" Then
+                        tmpStr = ""
                         Exit While
                     End If
                     Application.DoEvents()
@@ -252,12 +253,22 @@ ByVal cchBuffer As Integer) As Integer
                 End If
                 If binReplace = True Then
                     ExtractImages(tmpStr, BaseDir, SaveType, k & "/" & DoCount, smw, smh, DpiVal, ToGray, ToWhiteBlack, KeepExif)
-                    ' Image extraction skips saving and the continue-mode handshake and goes
-                    ' straight to the end-of-list check.
+                    If Abrt = True Then
+                        Exit While
+                    End If
+                    ' A cancelled picture save ends the batch. Otherwise image extraction skips
+                    ' saving and the continue-mode handshake and goes straight to the end-of-list
+                    ' check.
                     GoTo rp
                 Else
 
+                    ' Executing an On Error statement clears Err, so a document that fails to load is
+                    ' skipped instead of the previous one being saved under this file's name.
+                    On Error Resume Next
                     doc = New Document(tmpStr)
+                    If Err.Number <> 0 Then
+                        GoTo nx
+                    End If
                     pcount = doc.PageCount
                     docBuilder = New DocumentBuilder(doc)
                     Dim slen As Integer
@@ -412,6 +423,7 @@ ByVal cchBuffer As Integer) As Integer
 
                 End If
             End If
+nx:
             Application.DoEvents()
             ' In continue mode the loop never reaches rp. It ends only when ContinueDoMode is
             ' cleared.
@@ -560,7 +572,7 @@ rp:
                 If snum > SMW And hnum > SMH Then
                     NeedSave = True
                 Else
-                    NeedSave = True
+                    NeedSave = False
                 End If
                 cNum = cNum + 1
                 If NeedSave = True Then

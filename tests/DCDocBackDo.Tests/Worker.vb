@@ -68,9 +68,6 @@ Module Worker
     End Function
 
     ''' <summary>
-    ''' A 12 by 8 picture, red on the left half and blue on the right.
-    ''' </summary>
-    ''' <summary>
     ''' A protected document with a DATE field showing "field result" and a picture linked to a web address.
     ''' </summary>
     Function MakeRichDoc(ByVal DocPath As String) As String
@@ -92,6 +89,9 @@ Module Worker
         "<wp:inline><wp:extent cx=""1828800"" cy=""1219200""/><wp:docPr id=""1"" name=""P""><a:hlinkClick r:id=""rIdL""/></wp:docPr><a:graphic><a:graphicData uri=""http://schemas.openxmlformats.org/drawingml/2006/picture"">" &
         "<pic:pic><pic:nvPicPr><pic:cNvPr id=""1"" name=""P""/><pic:cNvPicPr/></pic:nvPicPr><pic:blipFill><a:blip r:embed=""rIdP""/></pic:blipFill><pic:spPr/></pic:pic></a:graphicData></a:graphic></wp:inline></w:drawing>"
 
+    ''' <summary>
+    ''' A 12 by 8 picture, red on the left half and blue on the right.
+    ''' </summary>
     Function MakePng(ByVal PngPath As String) As String
         Using B As New Bitmap(12, 8)
             For X = 0 To 11

@@ -61,13 +61,16 @@ Public Class WorkerTests
     End Sub
 
     <Fact>
-    Public Sub EmptyMissingAndShortPathsAreSkipped()
+    Public Sub EmptyMissingShortAndUnreadablePathsAreSkipped()
         Dim D = NewDir()
         Dim Doc = MakeRichDoc(Path.Combine(D, "kept.docx"))
+        Dim Bad = Path.Combine(D, "bad.docx")
+        File.WriteAllText(Bad, "not a document")
         Dim List = Path.Combine(D, "list.txt")
-        File.WriteAllText(List, vbCrLf & D.Replace("/", "\") & "\missing.docx" & vbCrLf & "a.do" & vbCrLf & Doc.Replace("/", "\") & vbCrLf)
-        Assert.Equal("ok", RunWorker(Fields(List, 1, "4", 2, "1", 4, "2")))
+        File.WriteAllText(List, vbCrLf & D.Replace("/", "\") & "\missing.docx" & vbCrLf & "a.do" & vbCrLf & Doc.Replace("/", "\") & vbCrLf & Bad.Replace("/", "\") & vbCrLf)
+        Assert.Equal("ok", RunWorker(Fields(List, 1, "5", 2, "1", 4, "2")))
         Assert.DoesNotContain("fldSimple", BodyXml(Doc))
+        Assert.Equal("not a document", File.ReadAllText(Bad))
     End Sub
 
     ''' <summary>
@@ -131,6 +134,18 @@ Public Class WorkerTests
             Assert.Equal(150, CInt(B.HorizontalResolution))
             Assert.True(B.GetPixel(1, 1).R > 200 And B.GetPixel(1, 1).B < 60)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub OnlyPicturesWiderAndTallerThanTheMinimumAreSaved()
+        ' The picture is 144 by 96 pt, so 144 by 96 px at 72 DPI.
+        Dim D = NewDir()
+        Dim Doc = MakeRichDoc(Path.Combine(D, "pics.docx"))
+        SaveSetting(AppTitle, "Default", "LDir", D)
+        RunWorker(Fields(ListOf(D, Doc), 14, "True", 16, "144", 17, "0"))
+        Assert.False(File.Exists(Path.Combine(D, "pics", "pics_提取的图片_0.png")))
+        RunWorker(Fields(ListOf(D, Doc), 14, "True", 16, "143", 17, "95"))
+        Assert.True(File.Exists(Path.Combine(D, "pics", "pics_提取的图片_0.png")))
     End Sub
 
     <Fact>
