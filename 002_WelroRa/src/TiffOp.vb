@@ -53,7 +53,9 @@ Module TiffOp
 
     Function SaveImgsToMultPageTiff(ByRef Img As Bitmap, ByVal ImgFile As String, ByVal OutFile As String, Optional ByRef Save As Boolean = False) As Boolean
         Dim eps As EncoderParameters
-        eps = New EncoderParameters(who)
+        eps = New EncoderParameters(1)
+        ' The first save opens a multi-page TIFF; each later call adds Img's active frame as a page.
+        eps.Param(0) = New EncoderParameter(Encoder.SaveFlag, CLng(If(Save, EncoderValue.MultiFrame, EncoderValue.FrameDimensionPage)))
         If Img Is Nothing Then
             Img = New Bitmap(ImgFile)
         End If
@@ -63,7 +65,7 @@ Module TiffOp
                 ' On Error runs again on each pass, which clears Err, so a successful retry leaves
                 ' the loop.
                 On Error Resume Next
-                Img.Save(OutFile, ImageFormat.Tiff)
+                Img.Save(OutFile, GetTiffCodec(who), eps)
                 ' Runtime error 61 is "Disk full"; the user may retry until the save succeeds or
                 ' Cancel is chosen.
                 If Err.Number = 61 Then
@@ -72,10 +74,13 @@ Module TiffOp
                     Exit Do
                 End If
             Loop While GetFileSave = MsgBoxResult.Retry
+            ' True only when the file was written; a failed or cancelled save leaves Err set.
+            SaveImgsToMultPageTiff = (Err.Number = 0)
             Save = False
             Exit Function
         End If
         Img.SaveAdd(eps)
+        SaveImgsToMultPageTiff = True
     End Function
     Function writeToFile(ByVal FileUrlDst As String, ByVal str As String, ByVal BCode As String) As String
 

@@ -136,6 +136,19 @@ Public Class ImageTests
     End Sub
 
     <Fact>
+    Public Sub SaveImgsToMultPageTiff_SavesFirstPageAndSaysWhetherItWrote()
+        Dim Img As Bitmap = Nothing, Save = True, Out = Path.Combine(Dir, "multi.tif")
+        Assert.True(SaveImgsToMultPageTiff(Img, MakeTiff(1), Out, Save))
+        Img.Dispose()
+        Assert.False(Save)
+        Assert.Equal(1, GetTiffPages(Out))
+        ' A folder that does not exist: nothing is written, and the result says so.
+        Img = Nothing : Save = True
+        Assert.False(SaveImgsToMultPageTiff(Img, Path.Combine(Dir, "scan.tif"), Path.Combine(Dir, "none", "multi.tif"), Save))
+        Img.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub writeToFile_WritesTextWithCharsetMark()
         Dim P = Path.Combine(Dir, "t.txt")
         writeToFile(P, "页A", "utf-8")
