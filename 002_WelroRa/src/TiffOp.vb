@@ -5,7 +5,7 @@ Module TiffOp
     Dim who As Integer = -1
 
     Public Function SplitTiffToOne(ByRef TiffFile() As String, ByVal OutPath As String)
-        Call SplitTiff(TiffFile, who)
+        Call SplitTiff(TiffFile, who, OutPath)
     End Function
 
     Public Function GetTiffPages(ByVal TiffFile As String) As Integer
@@ -17,7 +17,7 @@ Module TiffOp
         img = Nothing
     End Function
 
-    Private Sub SplitTiff(ByVal tifFiles() As String, ByVal WHo As Integer)
+    Private Sub SplitTiff(ByVal tifFiles() As String, ByVal WHo As Integer, ByVal OutPath As String)
         Using eps = New EncoderParameters(1)
             Dim ici As ImageCodecInfo = GetTiffCodec(WHo)
             ' CCITT Group 4 only accepts 1bpp images, which is why every page goes through cvt
@@ -31,16 +31,17 @@ Module TiffOp
             Dim bmp As Bitmap
 
             For Each tif In tifFiles
-                folder = Path.GetDirectoryName(tif)
+                folder = OutPath
                 fileTitle = Path.GetFileNameWithoutExtension(tif)
                 img = Image.FromFile(Path.GetFullPath(tif))
                 For ndx = 0 To img.GetFrameCount(FrameDimension.Page) - 1
                     '第几张
                     img.SelectActiveFrame(FrameDimension.Page, ndx)
-                    bmp = New Bitmap(img)
-                    bmp = cvt(bmp)
+                    Using page As New Bitmap(img)
+                        bmp = cvt(page)
+                    End Using
                     ' Pages are numbered from zero, e.g. scan.tif with 3 pages gives scan_0.tif to
-                    ' scan_2.tif beside the source.
+                    ' scan_2.tif in OutPath.
                     bmp.Save(Path.GetFullPath(String.Format("{0}\{1}_{2}.tif", folder, fileTitle, ndx)), ici, eps)
                     bmp.Dispose()
                 Next
@@ -238,9 +239,9 @@ Module TiffOp
             ' Pixels are packed most significant bit first, eight per byte: bval runs 128, 64 … 1,
             ' and the byte is stored when bit 1 is filled.
             For w As Integer = 0 To width - 1
-                ' Sums three bytes of each 4-byte pixel; above 500 sets the bit, e.g.
-                ' 200+200+150=550 gives 1, which is white in the default 1bpp palette.
-                sum = Integer.Parse(rgbaByte(k + 1)) + Integer.Parse(rgbaByte(k + 2)) + Integer.Parse(rgbaByte(k + 3))
+                ' Sums the blue, green and red bytes of each 4-byte pixel (alpha is the fourth); above
+                ' 500 sets the bit, e.g. 200+200+150=550 gives 1, which is white in the default 1bpp palette.
+                sum = Integer.Parse(rgbaByte(k)) + Integer.Parse(rgbaByte(k + 1)) + Integer.Parse(rgbaByte(k + 2))
                 If sum > 500 Then
                     b += CByte(bval)
                 End If
