@@ -114,9 +114,11 @@ Module CutEdges
             iHeight = h - StartY
         End If
 
-        ' The output is always 24-bit RGB, so any alpha channel is dropped.
+        ' The output is always 24-bit RGB, so any alpha channel is dropped; it starts white, so a
+        ' margin reaching past the left or top edge stays white.
         Dim bmpOut As New Bitmap(iWidth, iHeight, Imaging.PixelFormat.Format24bppRgb)
         Dim g As Graphics = Graphics.FromImage(bmpOut)
+        g.Clear(Color.White)
         g.DrawImage(b, New Rectangle(0, 0, iWidth, iHeight), New Rectangle(StartX, StartY, iWidth, iHeight), GraphicsUnit.Pixel)
         g.Dispose()
 

@@ -50,8 +50,9 @@ Module EndProcess
         Dim ps() As Process = Process.GetProcessesByName(Process_Name)
         Dim p As Process
         For Each p In ps
-            ' Kill throws if the process has already exited or cannot be terminated, and that
-            ' stops the remaining kills.
+            ' Kill throws if the process has already exited or cannot be terminated; Resume Next
+            ' goes on to the remaining kills.
+            On Error Resume Next
             p.Kill()
         Next
 
