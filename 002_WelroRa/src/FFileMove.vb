@@ -67,8 +67,8 @@ Public Class FFileMove
         BMoveFile.Enabled = False
         DupPath = Me.Tag
 100:
-        ' Rows are walked backwards because RemoveAt(i) shifts only later rows. Lower indexes in
-        ' ChMoveFile therefore still match ListBox4, which is never pruned.
+        ' Rows are walked backwards because RemoveRow(i) shifts only later rows, and it removes the
+        ' row from every list, so lower indexes in ChMoveFile still match ListBox4.
         For i = ChMoveFile.Items.Count - 1 To 0 Step -1
             ' Selecting the row fires the selection handlers, which move the side lists to this
             ' row and copy its check state into ListBox4.
@@ -84,6 +84,8 @@ Public Class FFileMove
                 If RMove.Checked = True Then
                     '移动
                     j = InStrRev(FilePath, ".", , CompareMethod.Binary)
+                    ' A name without an extension gets an empty Ext.
+                    If j = 0 Then j = Len(FilePath) + 1
                     Ext = Mid(FilePath, j)
                     DirPath = Form1.LMoveDir.Text & "\" & Strings.Left(FilePath, j - 1)
                     j = 1
@@ -101,7 +103,7 @@ Public Class FFileMove
                         On Error Resume Next
                         MoveFile(Sp, DirPath & Ext)
                     End If
-                    ChMoveFile.Items.RemoveAt(i)
+                    RemoveRow(i)
                     LST.Text = "状态：正在移动重复文件中..." & ChMoveFile.Items.Count
                 ElseIf RDel.Checked = True Then
                     On Error Resume Next
@@ -109,7 +111,7 @@ Public Class FFileMove
                     ' A row is removed only when Kill raised no error, so failed deletions stay
                     ' listed.
                     If Err.Number = 0 Then
-                        ChMoveFile.Items.RemoveAt(i)
+                        RemoveRow(i)
                         LST.Text = "状态：正在删除重复文件中..." & ChMoveFile.Items.Count
                     End If
                 Else
@@ -129,6 +131,10 @@ Public Class FFileMove
                             GoTo 300
                         End If
                     End If
+                    ' As for Kill, a row is removed only when the file went to the recycle bin.
+                    If Err.Number = 0 Then
+                        RemoveRow(i)
+                    End If
                 End If
             End If
             My.Application.DoEvents()
@@ -142,6 +148,17 @@ Public Class FFileMove
         RDelToBin.Enabled = True
         RMove.Enabled = True
         BMoveFile.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' Removes row i from ChMoveFile and from the four side lists, so that they stay parallel.
+    ''' </summary>
+    Private Sub RemoveRow(ByVal i As Integer)
+        ChMoveFile.Items.RemoveAt(i)
+        ListBox1.Items.RemoveAt(i)
+        ListBox2.Items.RemoveAt(i)
+        ListBox3.Items.RemoveAt(i)
+        ListBox4.Items.RemoveAt(i)
     End Sub
 
     Private Sub BSelect_Click(sender As Object, e As EventArgs)

@@ -165,7 +165,7 @@ Partial Public Class FLogin
         If ChQRCode.Checked Then
             Me.Height = 550
         Else
-            Me.Height = 248
+            Me.Height = 246
             Beep()
 
         End If

@@ -108,6 +108,8 @@ Public Class FPre
                 graphic2.DrawImage(photo, New Rectangle(0, 0, rect.Width, rect.Height), rect, GraphicsUnit.Pixel)
 
                 On Error Resume Next
+                ' The previous preview is released before the new one replaces it.
+                LPre.Image.Dispose()
                 LPre.Image = canvas2.Clone
                 canvas2.Dispose()
                 canvas2 = Nothing
@@ -149,6 +151,7 @@ Public Class FPre
                 Dim graphic2 As Graphics = Graphics.FromImage(canvas2)
                 graphic2.DrawImage(photo, New Rectangle(0, 0, rect.Width, rect.Height), rect, GraphicsUnit.Pixel)
 
+                LPre.Image.Dispose()
                 LPre.Image = canvas2.Clone
                 canvas2.Dispose()
                 canvas2 = Nothing
@@ -197,6 +200,7 @@ Public Class FPre
         LPre.Visible = False
         On Error Resume Next
         pdfpage.SendTo(Aspose_pdf_JpegDevice, AppPath & "\Tmp.jpeg")
+        n_pdfinputfile.Dispose()
 
         If Dir(AppPath & "\Tmp.jpeg") = "" Then
             NPage.Enabled = True
@@ -220,6 +224,8 @@ Public Class FPre
             Img4 = New Bitmap(AppPath & "\Tmp.jpeg")
             wid = Img4.Width
             hei = Img4.Height
+            ' Released at once, so that the zoom below can overwrite the file.
+            Img4.Dispose()
             wid2 = wid
             hei2 = hei
             wid1 = wid / hei

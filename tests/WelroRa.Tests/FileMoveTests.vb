@@ -108,7 +108,11 @@ Public Class FileMoveTests
         Assert.False(File.Exists(Path.Combine(Src, "a.txt")))
         Assert.True(File.Exists(Path.Combine(Src, "sub", "b.txt")))
         Assert.True(File.Exists(Path.Combine(Dst, "a.txt")))
-        OnUi(Sub() Assert.Equal({Path.Combine(Dst, "sub", "b.txt")}, Fm.FFileMove.ChMoveFile.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray()))
+        ' The side lists lose the same row, so the row left still names b.txt in ListBox4.
+        OnUi(Sub()
+                 Assert.Equal({Path.Combine(Dst, "sub", "b.txt")}, Fm.FFileMove.ChMoveFile.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray())
+                 Assert.Equal({Path.Combine("sub", "b.txt")}, Fm.FFileMove.ListBox4.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray())
+             End Sub)
     End Sub
 
     <Fact>
