@@ -275,7 +275,7 @@ Module AdjustAngle
         ImgW.SaveImageToBmpFile(TmpW, t & "\Tmp.bmp", ImgW.SystemEnum.windows, 1, False)
         ' GetRect sets MyWd, which the strip widths below depend on. If it finds no dark pixel, no
         ' rotation happens.
-        CutEdge = GetRect(lastInFile, W)
+        CutEdge = GetRect(lastInFile, W, t)
         SizeAngle = True
         If ChNoWhitevalue <> 0 Then
             ' Strip widths scale MyWd to page pixels. BlackW 900, AngCou 2.48 and L1 1000 give
@@ -335,6 +335,10 @@ Module AdjustAngle
             End If
 
             ImgW.LoadImageFromFile(OutFileExt, W, 0)
+
+            If ResolRete <> 0 Then
+                ImgW.ResampleImage(W, Chang, Kuan, 1)
+            End If
 
             If AdjustResolo <> 0 Then
                 ImgW.SetImageResolution(W, AdjustResolo)
@@ -397,6 +401,9 @@ Module AdjustAngle
                 OutFileExt = t & "\Bmp.bmp"
             End If
             ImgW.LoadImageFromFile(OutFileExt, W, 0)
+            If ResolRete <> 0 Then
+                ImgW.ResampleImage(W, Chang, Kuan, 1)
+            End If
             If AdjustResolo <> 0 Then
                 ImgW.SetImageResolution(W, AdjustResolo)
             End If
@@ -1107,13 +1114,13 @@ Module AdjustAngle
 
     End Function
     ''' <summary>
-    ''' Loads sFile into Img for the caller, thresholds it, and looks for the rightmost pixel with
-    ''' R, G and B at most 32, down to 10% of the width. Returns True and sets MyWd when one is
-    ''' found. Returns False when loading fails or nothing dark is found, and MyWd then keeps its
-    ''' earlier value.
+    ''' Loads sFile into Img for the caller, thresholds it, saves it as bmp.bmp in the working folder
+    ''' t, and looks for the rightmost pixel with R, G and B at most 32, down to 10% of the width.
+    ''' Returns True and sets MyWd when one is found, and bmp.bmp is then cut to a 400 px band left
+    ''' of it, on which AdjustImage measures the angle. Returns False when loading fails or nothing
+    ''' dark is found, and MyWd then keeps its earlier value.
     ''' </summary>
-    Private Function GetRect(ByVal sFile As String, ByRef Img As Integer) As Boolean
-        Dim t As String
+    Private Function GetRect(ByVal sFile As String, ByRef Img As Integer, ByVal t As String) As Boolean
         Dim NotCare As String
         Dim Ret As Integer
 

@@ -12,17 +12,18 @@ Public Class ImageTests
     Inherits Scratch
 
     ''' <summary>
-    ''' Saves as PNG a 1240x1754 white page with a 12 px dark frame inset 120 px and dark text bars
-    ''' every 60 px, turned Deg degrees clockwise.
+    ''' Saves as PNG a 1240x1754 white page with a 12 px dark frame inset 120 px (if Frame) and dark
+    ''' text bars every 60 px (if Text), turned Deg degrees clockwise.
     ''' </summary>
-    Private Function DrawPage(ByVal Name As String, ByVal Deg As Single) As String
+    Private Function DrawPage(ByVal Name As String, ByVal Deg As Single, Optional ByVal Frame As Boolean = True, Optional ByVal Text As Boolean = True) As String
         Const W = 1240, H = 1754
         Using B As New Bitmap(W, H), G = Graphics.FromImage(B)
             G.Clear(Color.White)
             G.TranslateTransform(W / 2.0F, H / 2.0F) : G.RotateTransform(Deg) : G.TranslateTransform(-W / 2.0F, -H / 2.0F)
             Using P As New Pen(Color.FromArgb(20, 20, 20), 12)
-                G.DrawRectangle(P, 120, 120, W - 240, H - 240)
+                If Frame Then G.DrawRectangle(P, 120, 120, W - 240, H - 240)
             End Using
+            If Not Text Then Return Save(B, Name)
             Dim Rnd As New Random(7)
             For Y = 220 To H - 260 Step 60
                 Dim X = 200
@@ -65,6 +66,27 @@ Public Class ImageTests
         End Using
         Dim Found As Boolean
         Assert.InRange(Skew(Out, Found), -1, 1)
+        ' The angle is measured on the 400 px band that GetRect cuts in the working folder.
+        Using Fs = File.OpenRead(Path.Combine(Dir, "bmp.bmp")), Img = Image.FromStream(Fs)
+            Assert.Equal(400, Img.Width)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' ResolRete resizes to ResolWidth also a page that is not turned: a white page, on which
+    ''' GetRect finds no dark pixel, and a blank framed page, on which AdjustMe finds no angle.
+    ''' </summary>
+    <Fact>
+    Public Sub AdjustImage_ResizesPagesItDoesNotTurn()
+        DrawPage("white.png", 0, False, False)
+        DrawPage("frame.png", 0, True, False)
+        Dim W = Dir.Replace("/"c, "\"c)
+        For Each Pg In {"white", "frame"}
+            AdjustImage(String.Join(vbTab, {W & "\" & Pg & ".png", W & "\" & Pg & ".jpg", W, "128", "20", "5", "80", "0", "0", "300", "620", "0", "1", "0", "0", "0", "0", "0", "1"}))
+            Using Fs = File.OpenRead(Path.Combine(Dir, Pg & ".jpg")), Img = Image.FromStream(Fs)
+                Assert.Equal(620, Img.Width)
+            End Using
+        Next
     End Sub
 
     <Fact>
