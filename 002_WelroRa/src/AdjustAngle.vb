@@ -156,8 +156,10 @@ Module AdjustAngle
             ImgW.RotateImage(W, 90, Color)
 
             ' After the turn the aspect ratio inverts, so 1000 wide means 1000 * LValue high; 3508
-            ' by 2480 gives 1000 by 1414.
+            ' by 2480 gives 1000 by 1414. L1 and L2 take that size for the frame check below.
             ImgW.ResampleToNewImage(W, TmpW, 1000, 1000 * LValue, 100)
+            L1 = 1000
+            L2 = 1000 * LValue
             On Error Resume Next
             ImgW.SaveImageToBmpFile(TmpW, t & "\Tmp.bmp", ImgW.SystemEnum.windows, 1, False)
             On Error Resume Next
@@ -726,11 +728,11 @@ Module AdjustAngle
         ' black has been seen, and takes DSr only when 30% to 80% of the column is non-black.
         If BlackLine = 0 Then
             BZero = 0
+            DSr = 0
             For BlackCow = 1 To Wt / 4
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
 
                 For BlackValue = 1 To Hs
 
@@ -787,11 +789,11 @@ Module AdjustAngle
         End If
 
 
+        DSr = 0
         For BlackCow = 1 To Hs * 0.3
             FirstBlack = 1
             BlackLine = 0
             NextBlaky = 0
-            DSr = 0
 
             For BlackValue = 1 To Wt
 
@@ -834,12 +836,12 @@ Module AdjustAngle
         NotInAWhite = 0
 
         If BlackLine = 0 Then
+            DSr = 0
             For BlackCow = 1 To Hs / 4
 
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
 
                 For BlackValue = 1 To Wt
 
@@ -888,11 +890,11 @@ Module AdjustAngle
             End If
         End If
         ' Scan rows upward from the bottom, through the lowest 30% of the height only.
+        DSr = 0
         For BlackValue = Hs To Hs * 0.7 Step -1
 
             FirstBlack = 1
             BlackLine = 0
-            DSr = 0
             NextBlaky = 0
 
             For BlackCow = 1 To Wt
@@ -933,11 +935,11 @@ Module AdjustAngle
 
         If BlackLine = 0 Then
             BZero = False
+            DSr = 0
             For BlackCow = Hs To Hs * 0.7 Step -1
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
 
                 For BlackValue = 1 To Wt
 
@@ -992,12 +994,12 @@ Module AdjustAngle
 
         ' Scan columns leftward from the right edge through the last 30% of the width; the retry
         ' below widens this to half the width.
+        DSr = 0
         For BlackValue = Wt To Wt * 0.7 Step -1
 
             FirstBlack = 1
             BlackLine = 0
             NextBlaky = 0
-            DSr = 0
 
             For BlackCow = 1 To Hs
 
@@ -1041,12 +1043,12 @@ Module AdjustAngle
 
         If BlackLine = 0 Then
 
+            DSr = 0
             For BlackValue = Wt To Wt / 2 Step -1
 
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
                 For BlackCow = 1 To Hs
 
                     ImgW.GetPixelColor(R1, CInt(BlackValue), CInt(BlackCow), R, G, B)
