@@ -156,8 +156,10 @@ Module AdjustAngle
             ImgW.RotateImage(W, 90, Color)
 
             ' After the turn the aspect ratio inverts, so 1000 wide means 1000 * LValue high; 3508
-            ' by 2480 gives 1000 by 1414.
+            ' by 2480 gives 1000 by 1414. L1 and L2 take that size for the frame check below.
             ImgW.ResampleToNewImage(W, TmpW, 1000, 1000 * LValue, 100)
+            L1 = 1000
+            L2 = 1000 * LValue
             On Error Resume Next
             ImgW.SaveImageToBmpFile(TmpW, t & "\Tmp.bmp", ImgW.SystemEnum.windows, 1, False)
             On Error Resume Next
@@ -275,7 +277,7 @@ Module AdjustAngle
         ImgW.SaveImageToBmpFile(TmpW, t & "\Tmp.bmp", ImgW.SystemEnum.windows, 1, False)
         ' GetRect sets MyWd, which the strip widths below depend on. If it finds no dark pixel, no
         ' rotation happens.
-        CutEdge = GetRect(lastInFile, W)
+        CutEdge = GetRect(lastInFile, W, t)
         SizeAngle = True
         If ChNoWhitevalue <> 0 Then
             ' Strip widths scale MyWd to page pixels. BlackW 900, AngCou 2.48 and L1 1000 give
@@ -335,6 +337,10 @@ Module AdjustAngle
             End If
 
             ImgW.LoadImageFromFile(OutFileExt, W, 0)
+
+            If ResolRete <> 0 Then
+                ImgW.ResampleImage(W, Chang, Kuan, 1)
+            End If
 
             If AdjustResolo <> 0 Then
                 ImgW.SetImageResolution(W, AdjustResolo)
@@ -397,6 +403,9 @@ Module AdjustAngle
                 OutFileExt = t & "\Bmp.bmp"
             End If
             ImgW.LoadImageFromFile(OutFileExt, W, 0)
+            If ResolRete <> 0 Then
+                ImgW.ResampleImage(W, Chang, Kuan, 1)
+            End If
             If AdjustResolo <> 0 Then
                 ImgW.SetImageResolution(W, AdjustResolo)
             End If
@@ -719,11 +728,11 @@ Module AdjustAngle
         ' black has been seen, and takes DSr only when 30% to 80% of the column is non-black.
         If BlackLine = 0 Then
             BZero = 0
+            DSr = 0
             For BlackCow = 1 To Wt / 4
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
 
                 For BlackValue = 1 To Hs
 
@@ -780,11 +789,11 @@ Module AdjustAngle
         End If
 
 
+        DSr = 0
         For BlackCow = 1 To Hs * 0.3
             FirstBlack = 1
             BlackLine = 0
             NextBlaky = 0
-            DSr = 0
 
             For BlackValue = 1 To Wt
 
@@ -827,12 +836,12 @@ Module AdjustAngle
         NotInAWhite = 0
 
         If BlackLine = 0 Then
+            DSr = 0
             For BlackCow = 1 To Hs / 4
 
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
 
                 For BlackValue = 1 To Wt
 
@@ -881,11 +890,11 @@ Module AdjustAngle
             End If
         End If
         ' Scan rows upward from the bottom, through the lowest 30% of the height only.
+        DSr = 0
         For BlackValue = Hs To Hs * 0.7 Step -1
 
             FirstBlack = 1
             BlackLine = 0
-            DSr = 0
             NextBlaky = 0
 
             For BlackCow = 1 To Wt
@@ -926,11 +935,11 @@ Module AdjustAngle
 
         If BlackLine = 0 Then
             BZero = False
+            DSr = 0
             For BlackCow = Hs To Hs * 0.7 Step -1
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
 
                 For BlackValue = 1 To Wt
 
@@ -985,12 +994,12 @@ Module AdjustAngle
 
         ' Scan columns leftward from the right edge through the last 30% of the width; the retry
         ' below widens this to half the width.
+        DSr = 0
         For BlackValue = Wt To Wt * 0.7 Step -1
 
             FirstBlack = 1
             BlackLine = 0
             NextBlaky = 0
-            DSr = 0
 
             For BlackCow = 1 To Hs
 
@@ -1034,12 +1043,12 @@ Module AdjustAngle
 
         If BlackLine = 0 Then
 
+            DSr = 0
             For BlackValue = Wt To Wt / 2 Step -1
 
                 FirstBlack = 1
                 BlackLine = 0
                 NextBlaky = 0
-                DSr = 0
                 For BlackCow = 1 To Hs
 
                     ImgW.GetPixelColor(R1, CInt(BlackValue), CInt(BlackCow), R, G, B)
@@ -1107,13 +1116,13 @@ Module AdjustAngle
 
     End Function
     ''' <summary>
-    ''' Loads sFile into Img for the caller, thresholds it, and looks for the rightmost pixel with
-    ''' R, G and B at most 32, down to 10% of the width. Returns True and sets MyWd when one is
-    ''' found. Returns False when loading fails or nothing dark is found, and MyWd then keeps its
-    ''' earlier value.
+    ''' Loads sFile into Img for the caller, thresholds it, saves it as bmp.bmp in the working folder
+    ''' t, and looks for the rightmost pixel with R, G and B at most 32, down to 10% of the width.
+    ''' Returns True and sets MyWd when one is found, and bmp.bmp is then cut to a 400 px band left
+    ''' of it, on which AdjustImage measures the angle. Returns False when loading fails or nothing
+    ''' dark is found, and MyWd then keeps its earlier value.
     ''' </summary>
-    Private Function GetRect(ByVal sFile As String, ByRef Img As Integer) As Boolean
-        Dim t As String
+    Private Function GetRect(ByVal sFile As String, ByRef Img As Integer, ByVal t As String) As Boolean
         Dim NotCare As String
         Dim Ret As Integer
 
