@@ -1,5 +1,5 @@
 ' Replaces the "Adodb.Stream" COM object (ADO Stream): a replacement written for this project,
-' holding only what 002_WelroRa (TiffOp.vb writeToFile, late bound through CreateObject) uses: a
+' holding only what WelroRa (TiffOp.vb writeToFile, late bound through CreateObject) uses: a
 ' text stream written to a file in its Charset, with the charset's byte order mark (utf-8, unicode).
 Imports System.IO
 Imports System.Runtime.InteropServices

@@ -1,5 +1,5 @@
 ' Replaces Aspose.Pdf: a replacement written for this project, holding only the members
-' 002_WelroRa (FPre.vb) calls: open a PDF, count its pages, and render one page to a JPEG.
+' WelroRa (FPre.vb) calls: open a PDF, count its pages, and render one page to a JPEG.
 ' No renderer is built here: pdfinfo and pdftoppm (Debian's poppler-utils) do the work.
 Imports System.IO
 

@@ -1,5 +1,5 @@
 ' Replaces the ImgW image library: a replacement written for this project, holding only the
-' members 002_WelroRa (AdjustAngle.vb) calls. Images are kept by integer handles (0 = none) as
+' members WelroRa (AdjustAngle.vb) calls. Images are kept by integer handles (0 = none) as
 ' 32-bit ARGB pixel arrays; the work is done with System.Drawing. Files are read and written
 ' through FileStreams, so paths with "\" resolve (MONO_IOMAP=all). A handle variable passed ByRef
 ' to Load/Resample/Clone that already holds an image gets the new image under the same number.
