@@ -55,18 +55,18 @@ ByVal cchBuffer As Integer) As Integer
         Dim k As Int64
         Dim c As Integer
         Dim AppName As String = "DCDocBackDo"
-        Dim FindFile As String
+        Dim OutFile As String
         Dim doc As Document
         Dim IsDocx As Boolean
         Dim frem As FindReplaceOptions
-        Dim doObj() As String
-        Dim binReplace As Boolean
-        Dim DojrrArr() As String
+        Dim InsertObjects() As String
+        Dim ExtractPictures As Boolean
+        Dim FindTexts() As String
         Dim WriteLogs As Boolean
         Dim retrun As Integer
         Dim tmpStr As String
         Dim tmpStr2 As String
-        Dim Dojr() As String
+        Dim ContinueDoFields() As String
         Dim DpiVal As Integer
         Dim docBuilder As DocumentBuilder
         Dim smw As Integer
@@ -79,13 +79,13 @@ ByVal cchBuffer As Integer) As Integer
         Dim swr As StreamReader
         Dim dostr As String
         Dim DoAll As Boolean
-        Dim CloneSelection As Boolean
+        Dim FindInsert As Boolean
         Dim path As String
-        Dim plen As Integer
-        Dim fsp As String
-        Dim da As String
-        Dim sDLL As String
-        Dim DelSetting As Integer
+        Dim InsertMode As Integer
+        Dim FindInsertFile As String
+        Dim InsertPicture As String
+        Dim InsertDocument As String
+        Dim PropertyMode As Integer
         Dim DoCount As Long
         Dim pcount As Long
         Dim ContinueMode As Boolean
@@ -97,9 +97,9 @@ ByVal cchBuffer As Integer) As Integer
         ExeDir = Microsoft.VisualBasic.Left(Application.ExecutablePath, epos - 1)
         ExeName = Mid(Application.ExecutablePath, epos + 1)
         WriteLogs = False
-        Dim ReadTmpDo As Boolean = False
+        Dim DoUnlink As Boolean = False
         IsDocx = False
-        FindFile = ""
+        OutFile = ""
         doc = Nothing
         docBuilder = Nothing
         frem = New FindReplaceOptions()
@@ -133,7 +133,7 @@ ByVal cchBuffer As Integer) As Integer
         drive = Application.ExecutablePath
         path = Microsoft.VisualBasic.Left(drive, InStrRev(drive, IO.Path.DirectorySeparatorChar) - 1)
         ' Arguments are tab-separated. By position: 0 list file, 1 total count, 2 DoAll, 3
-        ' logging, 4 unlink/property mode, 5 CloneSelection, 6 find/insert file, 7 insert mode, 8
+        ' logging, 4 unlink/property mode, 5 find/insert, 6 find/insert file, 7 insert mode, 8
         ' shared insert value, 14 image extraction, 15 to 22 image options.
         Dim args() As String = argLine.Split(Chr(9))
 
@@ -143,37 +143,37 @@ ByVal cchBuffer As Integer) As Integer
         ' Field 4 drives two settings. Any non-zero value turns on field and link removal, and the
         ' same number picks the property mode: 1 clears, 2 sets from saved values, 3 sets with the
         ' title from the file name.
-        ReadTmpDo = args(4)
-        DelSetting = args(4)
-        CloneSelection = args(5)
-        fsp = args(6)
+        DoUnlink = args(4)
+        PropertyMode = args(4)
+        FindInsert = args(5)
+        FindInsertFile = args(6)
         argsarr = Nothing
-        DojrrArr = Nothing
-        doObj = Nothing
-        plen = args(7)
-        ' da and sDLL both start as field 8, and plen keeps only one of them. plen is also passed
-        ' on as the replace type.
-        da = args(8)
-        sDLL = args(8)
-        If plen = 1 Then
-            sDLL = ""
-        ElseIf plen = 2 Then
-            da = ""
+        FindTexts = Nothing
+        InsertObjects = Nothing
+        InsertMode = args(7)
+        ' InsertPicture and InsertDocument both start as field 8, and InsertMode keeps only one
+        ' of them. InsertMode is also passed on as the replace type.
+        InsertPicture = args(8)
+        InsertDocument = args(8)
+        If InsertMode = 1 Then
+            InsertDocument = ""
+        ElseIf InsertMode = 2 Then
+            InsertPicture = ""
         End If
 
-        If CloneSelection = True Then
+        If FindInsert = True Then
 
-            swr = New StreamReader(fsp, Encoding.UTF8)
+            swr = New StreamReader(FindInsertFile, Encoding.UTF8)
             dostr = swr.ReadToEnd()
             swr.Close()
             swr.Dispose()
             ' The letter v separates the find list from the object list, so neither list may
-            ' contain it. Each list is split on CR only. With plen 0, the object list must have at
-            ' least as many entries as the find list.
+            ' contain it. Each list is split on CR only. With InsertMode 0, the object list must have
+            ' at least as many entries as the find list.
             argsarr = dostr.Split("v")
-            DojrrArr = argsarr(0).Split(Chr(13))
-            doObj = argsarr(1).Split(Chr(13))
-            c = UBound(DojrrArr)
+            FindTexts = argsarr(0).Split(Chr(13))
+            InsertObjects = argsarr(1).Split(Chr(13))
+            c = UBound(FindTexts)
         End If
 
         ' From here to the end of the procedure, a failing conversion, load, replace or property
@@ -186,7 +186,7 @@ ByVal cchBuffer As Integer) As Integer
             DoCount = 999999999
         End If
         tmpStr2 = ""
-        binReplace = args(14)
+        ExtractPictures = args(14)
         SaveType = args(15)
         smw = args(16)
         smh = args(17)
@@ -218,11 +218,12 @@ ByVal cchBuffer As Integer) As Integer
                 ' processed, so the same path sent twice in a row runs once. It stops waiting, with
                 ' no file to process, when ContinueDoMode is cleared.
                 While 1
-                    ' The default value holds a tab, so the split always yields two fields and
-                    ' Dojr(1) exists even when the ContinueDo key has not been written yet.
+                    ' The default value holds a tab, so the split always yields two fields, and
+                    ' ContinueDoFields(1) exists even when the ContinueDo key has not been
+                    ' written yet.
                     tmpStr = GetSetting(AppTitle, "Default", "ContinueDo", "" & vbTab & "")
-                    Dojr = tmpStr.Split(Chr(9))
-                    tmpStr = Dojr(0)
+                    ContinueDoFields = tmpStr.Split(Chr(9))
+                    tmpStr = ContinueDoFields(0)
                     If (Dir(tmpStr) <> "" And tmpStr <> tmpStr2) Then
                         tmpStr2 = tmpStr
                         Exit While
@@ -234,7 +235,7 @@ ByVal cchBuffer As Integer) As Integer
                     Application.DoEvents()
                 End While
 
-                FindFile = Dojr(1)
+                OutFile = ContinueDoFields(1)
             Else
                 tmpStr = sr.ReadLine()
 
@@ -251,7 +252,7 @@ ByVal cchBuffer As Integer) As Integer
                     ' progress and set to "ok" once it is finished.
                     SaveSetting(AppTitle, "Default", "ContinueDoOk", "")
                 End If
-                If binReplace = True Then
+                If ExtractPictures = True Then
                     ExtractImages(tmpStr, BaseDir, SaveType, k & "/" & DoCount, smw, smh, DpiVal, ToGray, ToWhiteBlack, KeepExif)
                     If Abrt = True Then
                         Exit While
@@ -290,10 +291,10 @@ ByVal cchBuffer As Integer) As Integer
                         ' DoAll overwrites the source file. Otherwise the result goes to the
                         ' executable's folder under the same file name.
                         If DoAll = True Then
-                            FindFile = tmpStr
+                            OutFile = tmpStr
                         Else
 
-                            FindFile = path & "\" & fname
+                            OutFile = path & "\" & fname
                         End If
                     End If
 
@@ -303,7 +304,7 @@ ByVal cchBuffer As Integer) As Integer
                     ' saved as Doc.
                     IsDocx = ext = "docx" Or ext = "docm" Or ext = "dotm"
 
-                    If ReadTmpDo = True Then
+                    If DoUnlink = True Then
                         Dim field As Field
                         ' Protection is removed first so that unlinking can change the document.
                         ' Hyperlinks are then cleared on every shape, including shapes nested
@@ -326,21 +327,21 @@ ByVal cchBuffer As Integer) As Integer
                         Next
                     End If
 
-                    If CloneSelection = True Then
+                    If FindInsert = True Then
                         Dim ii As Integer
                         For ii = 0 To c
-                            If plen = 0 Then
-                                Call FindTextForAddObject(DojrrArr(ii), doObj(ii), tmpStr, , doc, docBuilder, plen)
-                            ElseIf plen = 1 Then
-                                Call FindTextForAddObject(DojrrArr(ii), da, tmpStr, , doc, docBuilder, plen)
+                            If InsertMode = 0 Then
+                                Call FindTextForAddObject(FindTexts(ii), InsertObjects(ii), tmpStr, , doc, docBuilder, InsertMode)
+                            ElseIf InsertMode = 1 Then
+                                Call FindTextForAddObject(FindTexts(ii), InsertPicture, tmpStr, , doc, docBuilder, InsertMode)
                             Else
-                                Call FindTextForAddObject(DojrrArr(ii), sDLL, tmpStr, , doc, docBuilder, plen)
+                                Call FindTextForAddObject(FindTexts(ii), InsertDocument, tmpStr, , doc, docBuilder, InsertMode)
                             End If
                         Next
 
                     End If
 
-                    If DelSetting = 1 Then
+                    If PropertyMode = 1 Then
                         ' Each property is also emptied one by one after Clear, and a property
                         ' that refuses the value is simply skipped.
                         doc.BuiltInDocumentProperties.Clear()
@@ -365,8 +366,8 @@ ByVal cchBuffer As Integer) As Integer
                         doc.BuiltInDocumentProperties.Template = ""
                         On Error Resume Next
                         doc.BuiltInDocumentProperties.ContentType = ""
-                    ElseIf DelSetting = 2 Or DelSetting = 3 Then
-                        If DelSetting = 3 Then
+                    ElseIf PropertyMode = 2 Or PropertyMode = 3 Then
+                        If PropertyMode = 3 Then
                             slen = InStrRev(tmpStr, "\")
                             Dim newtitle As String
                             newtitle = Mid(tmpStr, slen + 1)
@@ -395,10 +396,10 @@ ByVal cchBuffer As Integer) As Integer
                             ' save sees only an error raised by this save and not one left over
                             ' from earlier steps.
                             On Error Resume Next
-                            docBuilder.Document.Save(FindFile, SaveFormat.Docx)
+                            docBuilder.Document.Save(OutFile, SaveFormat.Docx)
                         Else
                             On Error Resume Next
-                            docBuilder.Document.Save(FindFile, SaveFormat.Doc)
+                            docBuilder.Document.Save(OutFile, SaveFormat.Doc)
                         End If
                         If Err.Number <> 0 Then
                             ' The drive letter shown is the first character of the executable
@@ -504,12 +505,12 @@ rp:
         Dim ff As String
         Dim Fm As String
 
-        Dim snum As Double
+        Dim wnum As Double
         Dim i As Long
         Dim NeedSave As Boolean
         Dim sfname As String
         Dim alNum As Long
-        Dim shapeIndex As Integer
+        Dim slen As Integer
         Dim cNum As Long
         Dim retrun As MsgBoxResult
         ' Перечислить все объекты Shape в документе.
@@ -517,10 +518,10 @@ rp:
         i = 0
         alNum = shapes.Count
         sfname = ""
-        shapeIndex = InStrRev(sFile, "\")
-        sfname = Mid(sFile, shapeIndex + 1)
-        shapeIndex = InStrRev(sfname, ".")
-        sfname = Microsoft.VisualBasic.Left(sfname, shapeIndex - 1)
+        slen = InStrRev(sFile, "\")
+        sfname = Mid(sFile, slen + 1)
+        slen = InStrRev(sfname, ".")
+        sfname = Microsoft.VisualBasic.Left(sfname, slen - 1)
         On Error Resume Next
         ' Images go into a folder named after the source file without its extension, for example
         ' Path\b\ for b.docx.
@@ -528,7 +529,7 @@ rp:
         For Each shape As Shape In shapes
             If shape.HasImage Then
                 ' At 72 DPI one point is one pixel, so a shape 144 pt wide gives 144.
-                snum = ConvertUtil.PointToPixel(shape.Width, 72)
+                wnum = ConvertUtil.PointToPixel(shape.Width, 72)
                 Dim hnum As Double
                 hnum = ConvertUtil.PointToPixel(shape.Height, 72)
 
@@ -569,7 +570,7 @@ rp:
 
                 End If
 
-                If snum > SMW And hnum > SMH Then
+                If wnum > SMW And hnum > SMH Then
                     NeedSave = True
                 Else
                     NeedSave = False
