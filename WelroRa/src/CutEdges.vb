@@ -1,37 +1,36 @@
 Imports System.Security.Cryptography
 
 ''' <summary>
-''' Finds the content bounds with IsWhite, then crops with a margin scaled by WhiteBarRate percent
-''' of the content width.
+''' Finds the content bounds with IsNotWhite, then crops with a margin scaled by WhiteBarRate
+''' percent of the content width.
 ''' </summary>
 Module CutEdges
 
     Public Function CutImageWhitePart(ByVal FilePath As String, ByVal WhiteBarRate As Integer)
-        Dim cropped_l As Integer = 0
+        Dim cropped_top As Integer = 0
 
 
         Dim b As New Bitmap(IO.Path.GetFullPath(FilePath)) '打开图片
 
-        Dim cropped_l2, cropped_R, cropped_R2 As Integer
-        cropped_l2 = 0
-        cropped_R = b.Width
-        cropped_R2 = b.Height
+        Dim cropped_left, cropped_right, cropped_bottom As Integer
+        cropped_left = 0
+        cropped_right = b.Width
+        cropped_bottom = b.Height
 
-        Dim iArea, iWidth, iHeight As Integer
+        Dim iArea, iWidth As Integer
 
         Dim flag As Boolean
         Dim i, j As Integer
         Dim c As Color
-        Dim Clr = Color.White
 
-        ' Top edge is the first row with any pixel that IsWhite accepts; it stays 0 when no row
+        ' Top edge is the first row with any pixel that IsNotWhite accepts; it stays 0 when no row
         ' has one.
         For i = 0 To b.Height - 1
             flag = False
             For j = 0 To b.Width - 1
                 c = b.GetPixel(j, i)
-                If IsWhite(c) Then
-                    cropped_l = i
+                If IsNotWhite(c) Then
+                    cropped_top = i
                     flag = True
                     Exit For
                 End If
@@ -44,10 +43,10 @@ Module CutEdges
         ' edge.
         For j = 0 To b.Width - 1
             flag = False
-            For i = cropped_l To b.Height - 1
+            For i = cropped_top To b.Height - 1
                 c = b.GetPixel(j, i)
-                If IsWhite(c) Then
-                    cropped_l2 = j
+                If IsNotWhite(c) Then
+                    cropped_left = j
                     flag = True
                     Exit For
                 End If
@@ -58,10 +57,10 @@ Module CutEdges
         ' Bottom edge is scanned upward, checking only columns from the left edge onward.
         For i = b.Height - 1 To 0 Step -1
             flag = False
-            For j = cropped_l2 To b.Width - 1
+            For j = cropped_left To b.Width - 1
                 c = b.GetPixel(j, i)
-                If IsWhite(c) Then
-                    cropped_R2 = i
+                If IsNotWhite(c) Then
+                    cropped_bottom = i
                     flag = True
                     Exit For
                 End If
@@ -72,10 +71,10 @@ Module CutEdges
 
         For j = b.Width - 1 To 0 Step -1
             flag = False
-            For i = 0 To cropped_R2
+            For i = 0 To cropped_bottom
                 c = b.GetPixel(j, i)
-                If IsWhite(c) Then
-                    cropped_R = j
+                If IsNotWhite(c) Then
+                    cropped_right = j
                     flag = True
                     Exit For
                 End If
@@ -83,13 +82,12 @@ Module CutEdges
             If flag Then Exit For
         Next
 
-        iWidth = cropped_R - cropped_l2
-        iHeight = cropped_R2 - cropped_l2
+        iWidth = cropped_right - cropped_left
 
         ' Example: a width of 800 with WhiteBarRate 5 gives 800 * 5 / 100 = 40 pixels added on
         ' every side.
         iArea = Convert.ToInt32(iWidth * WhiteBarRate / 100)
-        Return Cut(b, cropped_l2 - iArea, cropped_l - iArea, cropped_R - cropped_l2 + 2 * iArea, cropped_R2 - cropped_l + 2 * iArea)
+        Return Cut(b, cropped_left - iArea, cropped_top - iArea, cropped_right - cropped_left + 2 * iArea, cropped_bottom - cropped_top + 2 * iArea)
 
     End Function
 
@@ -125,13 +123,13 @@ Module CutEdges
         Return bmpOut
     End Function
 
-    Public Function IsWhite(ByVal c As Color) As Boolean
+    Public Function IsNotWhite(ByVal c As Color) As Boolean
         ' Returns True when any channel is below 245, so only pixels with all three channels at
         ' 245 or more return False.
         If c.R < 245 Or c.G < 245 Or c.B < 245 Then
-            IsWhite = True
+            IsNotWhite = True
         Else
-            IsWhite = False
+            IsNotWhite = False
         End If
     End Function
 

@@ -17,8 +17,6 @@ Public Class FindAndInsertHyperlink
         Pic = link
         NewDoc = link
         Me.link = link
-        Pic = link
-        NewDoc = link
         Me.ReplaceType = ReplaceType
     End Sub
     Dim Pic As String = ""
