@@ -135,7 +135,7 @@ ByVal cchBuffer As Integer) As Integer
         ' Arguments are tab-separated. By position: 0 list file, 1 total count, 2 DoAll, 3
         ' logging, 4 unlink/property mode, 5 find/insert, 6 find/insert file, 7 insert mode, 8
         ' shared insert value, 14 image extraction, 15 to 22 image options.
-        Dim args() As String = argLine.Split(Chr(9))
+        Dim args() As String = argLine.Split(vbTab)
 
         DoCount = args(1)
         DoAll = args(2) = 1
@@ -171,8 +171,8 @@ ByVal cchBuffer As Integer) As Integer
             ' contain it. Each list is split on CR only. With InsertMode 0, the object list must have
             ' at least as many entries as the find list.
             argsarr = dostr.Split("v")
-            FindTexts = argsarr(0).Split(Chr(13))
-            InsertObjects = argsarr(1).Split(Chr(13))
+            FindTexts = argsarr(0).Split(vbCr)
+            InsertObjects = argsarr(1).Split(vbCr)
             c = UBound(FindTexts)
         End If
 
@@ -222,7 +222,7 @@ ByVal cchBuffer As Integer) As Integer
                     ' ContinueDoFields(1) exists even when the ContinueDo key has not been
                     ' written yet.
                     tmpStr = GetSetting(AppTitle, "Default", "ContinueDo", "" & vbTab & "")
-                    ContinueDoFields = tmpStr.Split(Chr(9))
+                    ContinueDoFields = tmpStr.Split(vbTab)
                     tmpStr = ContinueDoFields(0)
                     If (Dir(tmpStr) <> "" And tmpStr <> tmpStr2) Then
                         tmpStr2 = tmpStr

@@ -601,7 +601,6 @@ Module AdjustAngle
         Dim C1 As Integer
         Dim R1 As Integer
         Dim L1 As String
-        Dim L2 As String
         Dim Wt As Integer
         Dim Hs As Integer
         Dim Lv As Double
@@ -646,13 +645,9 @@ Module AdjustAngle
             bj = 0.2
             BanjieValue = 0.2
         End If
-        L2 = Hs
-        Wt = L1
-        Hs = L2
-        L1 = Wt
         ' Reduce to fit 485 by 437 keeping the aspect ratio; LRatio maps back. A 1000 by 1414
         ' image becomes 309 by 437, and LRatio is about 3.24.
-        Lv = Wt / (Hs * 1)
+        Lv = Wt / Hs
 
         If Wt > 485 Then
             Wt = 485

@@ -241,7 +241,7 @@ Module TiffOp
             For w As Integer = 0 To width - 1
                 ' Sums the blue, green and red bytes of each 4-byte pixel (alpha is the fourth); above
                 ' 500 sets the bit, e.g. 200+200+150=550 gives 1, which is white in the default 1bpp palette.
-                sum = Integer.Parse(rgbaByte(k)) + Integer.Parse(rgbaByte(k + 1)) + Integer.Parse(rgbaByte(k + 2))
+                sum = CInt(rgbaByte(k)) + CInt(rgbaByte(k + 1)) + CInt(rgbaByte(k + 2))
                 If sum > 500 Then
                     b += CByte(bval)
                 End If
