@@ -1,7 +1,7 @@
 ' Replaces ByteScout.TextRecognition: a replacement written for this project, and a plain
-' stand-in that recognises nothing. WelroRa (FLogin.CmdCharge.vb, FLogin.GetSupply.vb) uses it only to read a
-' payment screenshot in the self-service charge, a billing check; GetText always returns "", so
-' every screenshot is refused. It holds only the members those callers use.
+' stand-in that recognises nothing. WelroRa (FLogin.CmdCharge.vb, FLogin.GetSupply.vb) uses it
+' only to read a payment screenshot in the self-service charge, a billing check; GetText always
+' returns "", so every screenshot is refused. It holds only the members those callers use.
 Imports System.IO
 
 Public Class TextRecognizer
